@@ -1,0 +1,61 @@
+Partial Class Form1
+    Inherits System.Windows.Forms.Form
+
+
+    Private WithEvents dgv_dok As System.Windows.Forms.DataGridView
+    Friend WithEvents lb_Okres As System.Windows.Forms.Label
+    Friend WithEvents lk_Odswiez As System.Windows.Forms.LinkLabel
+    Friend WithEvents lb_Magazyn As System.Windows.Forms.Label
+    Friend WithEvents bt_generuj As System.Windows.Forms.Button
+    Friend WithEvents bt_zamknij As System.Windows.Forms.Button
+    Friend WithEvents Label2 As System.Windows.Forms.Label
+    Friend WithEvents tx_katalog As System.Windows.Forms.TextBox
+    Friend WithEvents bt_dir As System.Windows.Forms.Button
+    Friend WithEvents ToolTip1 As System.Windows.Forms.ToolTip
+    Friend WithEvents MenuStrip1 As System.Windows.Forms.MenuStrip
+    Friend WithEvents PlikToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ZakończToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents PomocToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents OProgramieToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents lb_demo As System.Windows.Forms.Label
+    Friend WithEvents lk_Dokument As System.Windows.Forms.LinkLabel
+    Friend WithEvents lb_Dokument As System.Windows.Forms.Label
+    Friend WithEvents lk_ZaznaczDok As System.Windows.Forms.LinkLabel
+    Friend WithEvents StatusStrip1 As System.Windows.Forms.StatusStrip
+    Friend WithEvents lb_status As System.Windows.Forms.ToolStripStatusLabel
+    Friend WithEvents pg1 As System.Windows.Forms.ToolStripProgressBar
+    Friend WithEvents lk_Okres As System.Windows.Forms.LinkLabel
+    Friend WithEvents lk_Magazyn As System.Windows.Forms.LinkLabel
+    Friend WithEvents PanelF8 As System.Windows.Forms.Panel
+    Friend WithEvents bt_F8_Czysc As System.Windows.Forms.Button
+    Friend WithEvents bt_F8_Zamknij As System.Windows.Forms.Button
+    Friend WithEvents bt_F8_OK As System.Windows.Forms.Button
+    Friend WithEvents tx_F8 As System.Windows.Forms.TextBox
+    Friend WithEvents lb_Wybierz As System.Windows.Forms.Label
+    Friend WithEvents PanelDown As System.Windows.Forms.Panel
+    Friend WithEvents PanelData As System.Windows.Forms.Panel
+    Friend WithEvents lk_Kategoria As LinkLabel
+    Friend WithEvents lb_Kategoria As Label
+    Friend WithEvents KonfiguracjaToolStripMenuItem As ToolStripMenuItem
+    Friend WithEvents ToolStripSeparator1 As ToolStripSeparator
+    Friend WithEvents lk_Flaga As LinkLabel
+    Friend WithEvents lb_Flaga As Label
+    Friend WithEvents PanelTop As FlowLayoutPanel
+    Friend WithEvents CMnu_Zaznacz As ContextMenuStrip
+    Friend WithEvents ZaznaczWszystkieToolStripMenuItem As ToolStripMenuItem
+    Friend WithEvents OdznaczWszystkieToolStripMenuItem As ToolStripMenuItem
+    Friend WithEvents ToolStripSeparator2 As ToolStripSeparator
+    Friend WithEvents OdwrocZaznacznieToolStripMenuItem As ToolStripMenuItem
+    Friend WithEvents ToolStripSeparator3 As ToolStripSeparator
+    Friend WithEvents WybierzZaznaczoneToolStripMenuItem As ToolStripMenuItem
+    Friend WithEvents lb_IloscDok As Label
+    Friend WithEvents bt_Email As Button
+    Friend WithEvents lk_RodzajEksportu As LinkLabel
+    Friend WithEvents lb_RodzajEksportu As Label
+    Friend WithEvents lb_StatusEksportu As Label
+    Friend WithEvents lk_StatusEksportu As LinkLabel
+    Friend WithEvents pic_NowaWersja As PictureBox
+    Friend WithEvents lb_GrupaKh As Label
+    Friend WithEvents lk_GrupaKh As LinkLabel
+    Friend WithEvents lb_CechaKh As Label
+End Class
