@@ -3,7 +3,6 @@ Imports System.IO
 Partial Public Class Form1
     Inherits System.Windows.Forms.Form
 
-    Public Const Reg_Proj_Update_Url As String = "https://updates.example/dane/AktualneWersje/MelreDex.xml"
     'Połączenie z bazą
 
 
