@@ -39,16 +39,13 @@ namespace MelreDex_COM
 		}
 
 		/// <summary>
-		/// Ustala uprawnienia programu. Wersja licencjonowana (demo = false, NIP podmiotu zgodny z okNip):
+		/// Ustala uprawnienia programu. Wersja licencjonowana (demo = false):
 		/// pełne uprawnienia, true. Demo przed demoData: komunikat wersji próbnej (pierwsze / kolejne
 		/// uruchomienie, zapamiętane w rejestrze), lb_demo pokazuje DEMO, true. Demo po demoData:
 		/// komunikat końca wersji próbnej i false (program kończy wywołujący).
 		/// </summary>
 		public static bool SprawdzWersjaDemoCzasowa(int programNumer, bool demo, ref bool wersjaDoPisania, ref int wersjaUprawnien, SqlConnection conn, string regProj, DateTime demoData, ref int licencjaNumer, Label lb_demo, string okNip, bool pokazBlad, string txtPierwszeUruchomienie, string txtKolejneUruchomienie, string txtKoniecDemo)
 		{
-			// Licencja obejmuje tylko podmiot o NIP okNip: inny podmiot zawsze pracuje jako demo.
-			if (!demo && !SprawdzNip(conn, okNip, pokazBlad, null))
-				demo = true;
 			if (lb_demo != null)
 			{
 				lb_demo.Text = demo ? "DEMO" : "";

@@ -17,17 +17,15 @@ namespace MelreDex_COM.Tests
 				Assert.Equal(oczekiwany, Wspolne_RALSAZA.SprawdzNip(c, nip, false, null));
 		}
 
-		[Theory]
-		[InlineData(true, "111-11-11-111")]
-		[InlineData(false, "222-22-22-222")]
-		public void DemoPoTerminieOdmawia(bool demo, string okNip)
+		[Fact]
+		public void DemoPoTerminieOdmawia()
 		{
 			bool doPisania = true, wynik = true;
 			int uprawnienia = 999, licencja = 0;
 			Label lb = new Label();
 			int okna;
 			using (SqlConnection c = Baza.Otworz())
-				okna = Baza.ZamykajKomunikaty(() => wynik = Wspolne_RALSAZA.SprawdzWersjaDemoCzasowa(47, demo, ref doPisania, ref uprawnienia, c, "MelreDex_Testy", new DateTime(2014, 7, 31), ref licencja, lb, okNip, false, "<c>pierwsze<cr><DemoData>", "<c>kolejne", "<c><b>Minął czas testowy.</b><cr><RegProj>"));
+				okna = Baza.ZamykajKomunikaty(() => wynik = Wspolne_RALSAZA.SprawdzWersjaDemoCzasowa(47, true, ref doPisania, ref uprawnienia, c, "MelreDex_Testy", new DateTime(2014, 7, 31), ref licencja, lb, "111-11-11-111", false, "<c>pierwsze<cr><DemoData>", "<c>kolejne", "<c><b>Minął czas testowy.</b><cr><RegProj>"));
 			Assert.False(wynik);
 			Assert.Equal(1, okna);
 			Assert.False(doPisania);
