@@ -328,6 +328,7 @@ Partial Class Form1
         'pic_NowaWersja
         '
         Me.pic_NowaWersja.Cursor = System.Windows.Forms.Cursors.Hand
+        Me.pic_NowaWersja.Image = System.Drawing.SystemIcons.Information.ToBitmap()
         Me.pic_NowaWersja.Margin = New System.Windows.Forms.Padding(3, 1, 3, 1)
         Me.pic_NowaWersja.Name = "pic_NowaWersja"
         Me.pic_NowaWersja.Size = New System.Drawing.Size(18, 18)

@@ -419,6 +419,13 @@ Public Class fm_konfiguracja
             End If
         End If
 
+        ' Checked before anything is stored, so leaving here keeps konf and the registry as they were.
+        If Not (Me.ch_FormatIntermarche.Checked Or Me.ch_FormatKamsoft.Checked Or Me.ch_formatTarkus.Checked Or Me.ch_FormatINGFaktoring.Checked) Then
+            tbc.SelectTab(tb_ogolne)
+            TipShowUni(Me.gr_Formaty, ToolTip1, "Jeden z formatów musi zostać włączony", True, 1.5D)
+            Exit Sub
+        End If
+
         If RodzajEksportow.Find(Function(p) p.TypPola = 1) IsNot Nothing Then
             konf.VInt1 = cmbD_IMKh.SelectedId
             konf.VStr2 = Me.tx_IM_kod_dostawcy.Text.Trim
@@ -503,14 +510,6 @@ Public Class fm_konfiguracja
         ' Changing the enabled formats requires a restart.
         If konf.VInt9 <> start_Format Then
             UruchomPonownie = True
-        End If
-
-        ' At this point the values above are already stored in konf in memory; leaving here only
-        ' skips WriteConfig.
-        If konf.VInt9 = 0 Then
-            tbc.SelectTab(tb_ogolne)
-            TipShowUni(Me.gr_Formaty, ToolTip1, "Jeden z formatów musi zostać włączony", True, 1.5D)
-            Exit Sub
         End If
 
         If konf.WriteConfig(Nothing, Nothing) Then
