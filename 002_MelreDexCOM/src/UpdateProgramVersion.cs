@@ -14,7 +14,7 @@ namespace MelreDex_COM
 {
 	/// <summary>
 	/// Aktualizacja programu z pliku wersji (XML: &lt;Wersja&gt; numer jak 162, &lt;Plik&gt; nazwa pliku
-	/// programu obok pliku wersji, opcjonalnie &lt;MinWersjaUprawnien&gt;). Adres pliku wersji zastępuje
+	/// programu obok pliku wersji). Adres pliku wersji zastępuje
 	/// wpis appSettings "UpdateUrl" w pliku .exe.config programu.
 	/// </summary>
 	public class UpdateProgramVersion
@@ -31,12 +31,10 @@ namespace MelreDex_COM
 		private int wersjaProgramuInt;
 		private int timeoutSek = 10;
 		private string system = "";
-		private int wersjaUprawnien;
 		private ToolStripProgressBar pg;
 		private PictureBox pic;
 		private ToolStripStatusLabel status;
 		private string plik;
-		private int minWersjaUprawnien;
 
 		public UpdateProgramVersion(string url, string programName, int wersjaProgramuInt)
 		{
@@ -54,8 +52,7 @@ namespace MelreDex_COM
 
 		/// <summary>
 		/// Ustawia adres pliku wersji, czas oczekiwania (sekundy), kontrolki postępu i obrazka nowej
-		/// wersji. menuAktualizacji dodaje do menu Pomoc pozycję sprawdzenia aktualizacji. Wersja jest
-		/// proponowana, gdy wersjaUprawnien obejmuje MinWersjaUprawnien z pliku wersji.
+		/// wersji. menuAktualizacji dodaje do menu Pomoc pozycję sprawdzenia aktualizacji.
 		/// </summary>
 		public void Init(string url, string programName, int timeoutSek, bool menuAktualizacji, ToolStripMenuItem pomoc, ToolStripProgressBar pg, PictureBox pic_NowaWersja, ToolStripStatusLabel status, int wersjaUprawnien, int wersjaProgramuInt, string system, RALSAZALicense lic)
 		{
@@ -66,7 +63,6 @@ namespace MelreDex_COM
 			this.pg = pg;
 			pic = pic_NowaWersja;
 			this.status = status;
-			this.wersjaUprawnien = wersjaUprawnien;
 			this.wersjaProgramuInt = wersjaProgramuInt;
 			this.system = system ?? "";
 			Licencja = lic;
@@ -130,14 +126,10 @@ namespace MelreDex_COM
 				string nazwa = root["Plik"] == null ? "" : root["Plik"].InnerText.Trim();
 				if (!PoprawnaNazwaPliku(nazwa))
 					return false;
-				int min = 0;
-				if (root["MinWersjaUprawnien"] != null && !int.TryParse(root["MinWersjaUprawnien"].InnerText.Trim(), NumberStyles.AllowLeadingSign, CultureInfo.InvariantCulture, out min))
-					return false;
 				lock (blokada)
 				{
 					NewProgramVersion = wersja.ToString(CultureInfo.InvariantCulture);
 					plik = nazwa;
-					minWersjaUprawnien = min;
 				}
 				return true;
 			}
@@ -283,7 +275,7 @@ namespace MelreDex_COM
 			lock (blokada)
 			{
 				int nowa;
-				return int.TryParse(NewProgramVersion, NumberStyles.None, CultureInfo.InvariantCulture, out nowa) && nowa > wersjaProgramuInt && wersjaUprawnien >= minWersjaUprawnien;
+				return int.TryParse(NewProgramVersion, NumberStyles.None, CultureInfo.InvariantCulture, out nowa) && nowa > wersjaProgramuInt;
 			}
 		}
 
@@ -343,7 +335,7 @@ namespace MelreDex_COM
 			if (NowaWersjaDostepna())
 				ZaproponujAktualizacje();
 			else
-				Wspolne_RALSAZA.info("Używana wersja programu: " + WersjaTekst(wersjaProgramuInt) + Wspolne_RALSAZA.NewLine(1) + "Wersja do pobrania: " + WersjaTekst(int.Parse(NewProgramVersion, CultureInfo.InvariantCulture)) + (minWersjaUprawnien > wersjaUprawnien ? Wspolne_RALSAZA.NewLine(1) + "Licencja nie obejmuje tej wersji." : ""));
+				Wspolne_RALSAZA.info("Używana wersja programu: " + WersjaTekst(wersjaProgramuInt) + Wspolne_RALSAZA.NewLine(1) + "Wersja do pobrania: " + WersjaTekst(int.Parse(NewProgramVersion, CultureInfo.InvariantCulture)));
 		}
 
 		private void ZaproponujAktualizacje()
