@@ -63,6 +63,7 @@ Partial Public Class Form1
         If ListaDoEksp.Count = 0 Then
             'Nie zaznaczono dokumentów do eksportu
             Wspolne_RALSAZA.TipShowUni(ButtonGen, ToolTip1, "Nie zaznaczono dokumentów do eksportu", True, 1.5)
+            lb_status.Text = tx : pg1.Visible = False
             Return PlikError
         End If
 
@@ -342,6 +343,7 @@ Partial Public Class Form1
     Private Sub bt_F8_Zamknij_Click(sender As Object, e As EventArgs) Handles bt_F8_Zamknij.Click
         DtDok.DefaultView.RowFilter = ""
         PanelF8.Visible = False
+        Me.CancelButton = bt_zamknij
         dgv_dok.Focus()
     End Sub
 

@@ -181,8 +181,8 @@ Partial Public Class Form1
             dgv_dok.Columns.Item("Zaznacz").DefaultCellStyle.Alignment = DataGridViewContentAlignment.MiddleCenter
             dgv_dok.Columns.Item("Zaznacz").Resizable = DataGridViewTriState.NotSet
             dgv_dok.Columns.Item("Zaznacz").Width = 60
-            ' The only editable column.
-            dgv_dok.Columns.Item("Zaznacz").ReadOnly = False
+            ' Read-only too: the click and Space handlers tick the rows, an editable box would untick them.
+            dgv_dok.Columns.Item("Zaznacz").ReadOnly = True
 
             dgv_dok.Columns.Item("Status").Visible = DokStatusWidoczne
             dgv_dok.Columns.Item("Status").HeaderText = "S"

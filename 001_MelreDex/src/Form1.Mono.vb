@@ -8,6 +8,13 @@ Partial Public Class Form1
     ''' procedura nic nie zmienia.
     ''' </summary>
     Private Sub dgv_dok_DataSourceChanged(sender As Object, e As EventArgs) Handles dgv_dok.DataSourceChanged
+        ' Bez źródła danych znikają kolumny utworzone z tabeli, więc i dodane tu kolumny obrazków; inaczej
+        ' po ponownym powiązaniu stałyby przed pozostałymi (Zaznacz nie byłaby już kolumną 0).
+        If dgv_dok.DataSource Is Nothing Then
+            For i As Integer = dgv_dok.Columns.Count - 1 To 0 Step -1
+                If TypeOf dgv_dok.Columns(i) Is DataGridViewImageColumn Then dgv_dok.Columns.RemoveAt(i)
+            Next
+        End If
         Dim dt As DataTable = TryCast(dgv_dok.DataSource, DataTable)
         If dt Is Nothing OrElse Not dgv_dok.AutoGenerateColumns Then Exit Sub
 
