@@ -5,7 +5,7 @@ Imports System.Xml
 Partial Public Class Form1
     Inherits System.Windows.Forms.Form
 
-    Private Function fs_EDIxml(ByVal DtDoc As DataTable, ByVal DtDocO As DataTable, ByVal DtPoz As DataTable) As Boolean
+    Private Function fs_EDIxml(ByVal DtDoc As DataTable, ByVal DtDocO As DataTable, ByVal DtPoz As DataTable, ByRef Plik As String) As Boolean
         Dim DtRabata As Date = Today
 
         Dim xmldoc As XmlDocument = Nothing
@@ -18,7 +18,6 @@ Partial Public Class Form1
         Dim xmlPoz As XmlElement
         Dim lp As Integer = 1
         Dim OdbiorcaKod As String
-        Dim Plik As String
         Dim nazwaPoz As String
         Dim RowDoc As DataRow
         Dim RowDocO As DataRow = Nothing
@@ -35,8 +34,8 @@ Partial Public Class Form1
         Dim KO_Netto As Decimal
         Dim KodKNabywcy As String = "''"
 
-        ' The configured field's PoleSQL is used as the column name in both rows. konf and
-        ' LSPolaKInterMarche must be set before this runs.
+        ' The configured field's PoleSQL is the column name in the document row; DtDocO carries
+        ' the buyer code as GLN. konf and LSPolaKInterMarche must be set before this runs.
         Dim pole As Wspolne_RALSAZA.PolaWlasne = LSPolaKInterMarche.Find(Function(p) p.IDPola = konf.VInt1)
         If pole IsNot Nothing Then KodKNabywcy = pole.PoleSQL
 
@@ -44,11 +43,11 @@ Partial Public Class Form1
 
         OdbiorcaKod = ""
         RowDoc = DtDoc.Rows(0)
-        ' The buyer code comes from the DtDocO row first and falls back to the document row. It is
+        ' The buyer code comes from DtDocO (GLN) first and falls back to the document row. It is
         ' trimmed, and if it is still empty the export stops with an error.
         If DtDocO.Rows.Count > 0 Then
             RowDocO = DtDocO.Rows(0)
-            If Not IsDBNull(RowDocO(KodKNabywcy)) Then OdbiorcaKod = RowDocO(KodKNabywcy).ToString.Trim
+            If Not IsDBNull(RowDocO("GLN")) Then OdbiorcaKod = RowDocO("GLN").ToString.Trim
         End If
 
         If String.IsNullOrEmpty(OdbiorcaKod) Then

@@ -67,11 +67,11 @@ Partial Public Class Form1
         End If
 
 
-        ' Only ids 2, 4, 8 and 16 produce files. Ids 1 and 3, or any other value, leave PlikInfo
-        ' empty, and the user then sees the error tip.
+        ' Ids 1, 2, 4, 8 and 16 produce files; 1 and 2 both use the EDI/InterMarche writer. Id 3,
+        ' or any other value, leaves PlikInfo empty, and the user then sees the error tip.
         Select Case cmbM_RodzjaEksp.WybraneId
             Case 2
-                PlikInfo = Zapisz_EDIXML(ListaDoEksp, KatalogEksportu)
+                PlikInfo = Zapisz_EDIXML(ListaDoEksp, KatalogEksportu, 2)
             Case 4
                 PlikInfo = Zapisz_KamsoftXML(ListaDoEksp, KatalogEksportu)
             Case 8
@@ -79,7 +79,7 @@ Partial Public Class Form1
             Case 16
                 PlikInfo = Zapisz_INGFaktoring(ListaDoEksp, KatalogEksportu)
             Case 1
-                Exit Select
+                PlikInfo = Zapisz_EDIXML(ListaDoEksp, KatalogEksportu, 1)
             Case 3
                 Exit Select
         End Select

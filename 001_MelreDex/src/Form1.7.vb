@@ -232,7 +232,7 @@ Partial Public Class Form1
                     "(ISNULL(D.dok_KwGotowkaPrzedplata, CONVERT(money, 0)) + ISNULL(D.dok_KwPrzelewPrzedplata, CONVERT(money, 0)) " & vbCrLf & _
                     "                         + ISNULL(D.dok_KwKartaPrzedplata, CONVERT(money, 0)) + ISNULL(D.dok_KwGotowka, CONVERT(money, 0)) + ISNULL(D.dok_KwKarta, CONVERT(money, 0)) + ISNULL(D.dok_KwKredyt, CONVERT(money, 0))" & vbCrLf & _
                     "                         + ISNULL(D.dok_KwPrzelew, CONVERT(money, 0)) + ISNULL(D.dok_KwDoZaplaty, CONVERT(money, 0))) AS dok_KwWartoscWWalucie " & NewLine(1) & _
-                    "FROM dbo.dok__Dokument D LEFT JOIN dbo.adr_Historia A ON D.dok_PlatnikAdreshId=A.adrh_Id LEFT JOIN dbo.kh__Kontrahent K ON K.kh_id=D.dok_PlatnikId WHERE D.dok_Id="
+                    "FROM dbo.dok__Dokument D LEFT JOIN dbo.adr_Historia A ON D.dok_PlatnikAdreshId=A.adrh_Id LEFT JOIN dbo.kh__Kontrahent K ON K.kh_id=D.dok_PlatnikId LEFT JOIN dbo.pw_dane W ON (W.pwd_IdObiektu=D.dok_PlatnikId AND W.pwd_TypObiektu=-12) WHERE D.dok_Id="
 
                 For Each plv As PolaWlasne In LDokId
                     ' The CSV accepts types 131072 to 131077 and 393216 to 393218. Only types 2
@@ -281,8 +281,8 @@ Partial Public Class Form1
                                         If KwTypLoc = 2 Then KwDoNrPelnyLoc = ""
                                         If konf.VBool6 Then
                                             ' With this setting, "FS 15/A" is written as "15/A".
-                                            KwNumerLoc = KwNumerLoc.Replace("FS", "").Replace("KFS", "").Replace(" ", "")
-                                            KwDoNrPelnyLoc = KwDoNrPelnyLoc.Replace("FS", "").Replace("KFS", "").Replace(" ", "")
+                                            KwNumerLoc = KwNumerLoc.Replace("KFS", "").Replace("FS", "").Replace(" ", "")
+                                            KwDoNrPelnyLoc = KwDoNrPelnyLoc.Replace("KFS", "").Replace("FS", "").Replace(" ", "")
                                         End If
 
                                         ' Columns are separated by semicolons: buyer; number;

@@ -132,7 +132,6 @@ Partial Public Class Form1
                         ' runs.
                         nzwpliku = pok.NazwaPola.Replace(" \ ", "_").Replace(" ", "_").Replace("/", "_")
                         FilePath = Path.Combine(PthDir, ReplaceCharFileName(nzwpliku))
-                        FilePath += ".xml"
 
 
                         Select Case pok.TypPola
@@ -154,6 +153,7 @@ Partial Public Class Form1
                             End While
                         Catch ex As Exception
                         End Try
+                        FilePath += ".xml"
 
                         ' The loop runs on the UI thread, so Refresh and DoEvents let the status
                         ' label repaint between documents.
@@ -193,7 +193,7 @@ Partial Public Class Form1
                                             ' Only documents whose XML was written get into the
                                             ' returned list and the send log.
                                             LSPlikiBLOZ.Add(New PolaWlasne(IdDok, FilePath, Temail, 0, pok.NazwaPola, True))
-                                            InsertLogWysylka(Myconn.SqlConn, IdDok, 8, 1, Date.Now, Nothing)
+                                            InsertLogWysylka(Myconn.SqlConn, IdDok, 4, 1, Date.Now, Nothing)
                                         End If
                                     End If
                                 End If
@@ -213,7 +213,7 @@ Partial Public Class Form1
         Return LSPlikiBLOZ
 
     End Function
-    Private Function Zapisz_EDIXML(ByVal LDokId As List(Of PolaWlasne), ByVal PthDir As String) As List(Of PolaWlasne)
+    Private Function Zapisz_EDIXML(ByVal LDokId As List(Of PolaWlasne), ByVal PthDir As String, ByVal Rodzaj As Integer) As List(Of PolaWlasne)
 
         Dim DtDoc As New DataTable 'tabela z danymi dokumentu
         Dim DtPoz As New DataTable 'tabela z danymi pozycji dokumentów
@@ -227,9 +227,10 @@ Partial Public Class Form1
         Dim LSPlikiBLOZ As New List(Of PolaWlasne)
         Dim PlyB As String = "''"
         Dim pok As PolaWlasne
+        Dim Plik As String = ""
 
-        'pobieranie nazw pól własnych
-        pok = LsPolaKEdiXML.Find(Function(p) p.IDPola = konf.VInt2)
+        'pobieranie nazw pól własnych: InterMarche (1) pole kodu odbiorcy VInt1, EDI XML (2) pole GLN VInt2
+        pok = If(Rodzaj = 1, LSPolaKInterMarche, LsPolaKEdiXML).Find(Function(p) p.IDPola = If(Rodzaj = 1, konf.VInt1, konf.VInt2))
         If pok IsNot Nothing Then
             PlyB = pok.PoleSQL
         Else
@@ -242,10 +243,15 @@ Partial Public Class Form1
 
             IdDok = pok.IDPola
 
-            ' Aliased GLN for the EDI document.
+            ' Aliased GLN: fs_EDIxml reads the buyer code under this name.
             If DaneNabywcyOdbiorcy(IdDok, DtKH, DtKHAdr, "ISNULL (" & PlyB & ",'') as GLN", "") Then
                 If DaneDokumentu(IdDok, DtDoc, DtPlat, DtPoz, DtZrodl, 0, czyZaplacono, "", "", "") Then
-                    Call fs_EDIxml(DtDoc, DtKH, DtPoz)
+                    If fs_EDIxml(DtDoc, DtKH, DtPoz, Plik) Then
+                        Dim Temail As String = ""
+                        If DtKH.Rows.Count = 1 Then Temail = If(DtKH.Rows(0)("EmailEF").ToString.Contains("@"), DtKH.Rows(0)("EmailEF").ToString.Trim, If(DtKH.Rows(0)("kh_email").ToString.Contains("@"), DtKH.Rows(0)("kh_email").ToString.Trim, ""))
+                        LSPlikiBLOZ.Add(New PolaWlasne(IdDok, Plik, Temail, 0, pok.NazwaPola, True))
+                        InsertLogWysylka(Myconn.SqlConn, IdDok, Rodzaj, 1, Date.Now, Nothing)
+                    End If
                 End If
             End If
         Next
