@@ -2,6 +2,9 @@ using System;
 using System.Data.SqlClient;
 using System.Windows.Forms;
 
+// Testy pokazują i zamykają okna komunikatów jednego procesu: klasy testów nie mogą biec równolegle.
+[assembly: Xunit.CollectionBehavior(DisableTestParallelization = true)]
+
 namespace MelreDex_COM.Tests
 {
 	/// <summary>Połączenie z demonstracyjną bazą GT (stand-in stubs/sqlserver) i zamykanie okien komunikatów.</summary>
