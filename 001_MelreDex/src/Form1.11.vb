@@ -43,7 +43,7 @@ Partial Public Class Form1
 
         OdbiorcaKod = ""
         RowDoc = DtDoc.Rows(0)
-        ' The buyer code comes from DtDocO (GLN) first and falls back to the document row. It is
+        ' The buyer code comes from DtDocO (GLN) first and falls back to the InterMarche field of the document row. It is
         ' trimmed, and if it is still empty the export stops with an error.
         If DtDocO.Rows.Count > 0 Then
             RowDocO = DtDocO.Rows(0)
@@ -51,7 +51,7 @@ Partial Public Class Form1
         End If
 
         If String.IsNullOrEmpty(OdbiorcaKod) Then
-            If Not IsDBNull(RowDoc(KodKNabywcy)) Then OdbiorcaKod = RowDoc(KodKNabywcy).ToString.Trim
+            If pole IsNot Nothing AndAlso Not IsDBNull(RowDoc(KodKNabywcy)) Then OdbiorcaKod = RowDoc(KodKNabywcy).ToString.Trim
         End If
         If String.IsNullOrEmpty(OdbiorcaKod) Then
             Wspolne_RALSAZA.blad("Dla dokumentu: " & RowDoc("dok_NrPelny").ToString & " brak kodu odbiorcy. Eksport nie jest możliwy", Nothing, Nothing, Nothing)

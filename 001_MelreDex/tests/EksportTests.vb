@@ -156,6 +156,9 @@ Public Class EksportTests
 
         Assert.Single(Pliki(), Function(f) f.StartsWith("AP001-DOSTAWCA1-"))
         Assert.Equal("2:1,2:2,3:1", Log())
+
+        Form1.konf.VInt1 = 0 ' bez pola InterMarche kupujący bez kodu EDI dostaje swój komunikat
+        Assert.Contains("FSd 1/2026 brak kodu odbiorcy", Assert.Single(Generuj(2, "FSd 1/2026")))
     End Sub
 
     <Fact>
