@@ -1,6 +1,3 @@
-Imports System.IO
-Imports System.Reflection
-
 ''' <summary>
 ''' Wybór numeru flagi przy zakładaniu flagi "Wyeksportowany dokument" (fm_konfiguracja). Wywołujący
 ''' podstawia do dgv.DataSource tabelę z kolumnami ID (numer flagi) i FLW (pusta kolumna obrazka);
@@ -11,13 +8,13 @@ Public Class fm_WybierzFlage
     ''' <summary>Wybrany numer flagi (kolumna ID), -1 gdy okno zamknięto bez wyboru</summary>
     Public WybranaFlagaId As Integer = -1
 
-    ''' <summary>Obrazki flag 20x15 wycięte z paska flagi.bmp; indeks = numer flagi mod 100</summary>
-    Private FlagaImage(100) As Bitmap
+    ''' <summary>Obrazki flag okna głównego (Form1.LoadImagesFlagaStatus); indeks = numer flagi mod 100</summary>
+    Private FlagaImage() As Bitmap
     ''' <summary>Pusty (przezroczysty) obrazek, gdy obrazka flagi nie ma</summary>
     Private Shared ReadOnly PustyObrazek As New Bitmap(1, 1)
 
     Private Sub fm_WybierzFlage_Load(sender As Object, e As EventArgs) Handles MyBase.Load
-        WczytajObrazkiFlag()
+        FlagaImage = Application.OpenForms.OfType(Of Form1)().First().FlagaImage
         UzupelnijKolumny()
         UstawKolumny()
     End Sub
@@ -75,30 +72,6 @@ Public Class fm_WybierzFlage
         Next
         Return Nothing
     End Function
-
-    ''' <summary>
-    ''' Tnie pasek flagi.bmp (zasób MelreDex.flagi.bmp) na kafelki 20x15: flaga n od x = n*20, tak
-    ''' jak Form1.LoadImagesFlagaStatus. Brak zasobu zostawia puste obrazki.
-    ''' </summary>
-    Private Sub WczytajObrazkiFlag()
-        Dim pasek As Bitmap = Nothing
-        Try
-            Dim strm As Stream = Assembly.GetExecutingAssembly().GetManifestResourceStream(Assembly.GetExecutingAssembly().GetName().Name + ".flagi.bmp")
-            If strm IsNot Nothing Then pasek = New Bitmap(strm)
-        Catch ex As Exception
-            pasek = Nothing
-        End Try
-        If pasek Is Nothing Then Exit Sub
-
-        pasek.MakeTransparent(Color.Magenta)
-        For a As Integer = 1 To 100
-            FlagaImage(a) = New Bitmap(20, 15)
-            Using g As Graphics = Graphics.FromImage(FlagaImage(a))
-                g.DrawImage(pasek, 0, 0, New Rectangle(a * 20, 0, 20, 15), GraphicsUnit.Pixel)
-            End Using
-        Next
-        pasek.Dispose()
-    End Sub
 
     Private Sub dgv_CellFormatting(sender As Object, e As DataGridViewCellFormattingEventArgs) Handles dgv.CellFormatting
         If e.RowIndex < 0 OrElse e.ColumnIndex < 0 Then Exit Sub
