@@ -32,7 +32,7 @@ Public Class EksportTests
 
     ''' <summary>Rodzaje eksportu z logu (dml_Rodzaj) dla dokumentów, po dok_id.</summary>
     Private Shared Function Log() As String
-        Return String.Join(",", Sql("SELECT dml_DokId, dml_Rodzaj FROM dbo.ralsaza_LogWysylki ORDER BY dml_DokId").Rows.Cast(Of DataRow)().Select(Function(r) r(0) & ":" & r(1)))
+        Return String.Join(",", Sql("SELECT dml_DokId, dml_Rodzaj FROM dbo.ralsaza_LogWysylki ORDER BY dml_DokId, dml_Rodzaj").Rows.Cast(Of DataRow)().Select(Function(r) r(0) & ":" & r(1)))
     End Function
 
     ''' <summary>Lista okna (ostatnie 30 dni, każdy status eksportu), wybrany rodzaj, zaznaczone dokumenty, akcja; zwraca komunikaty.</summary>

@@ -200,32 +200,34 @@ Public Class KonfiguracjaTests
         ' Plik wersji tylko na 127.0.0.1, pod adresem UpdateUrl z App.config testów.
         Dim adres As New Uri(Configuration.ConfigurationManager.AppSettings("UpdateUrl"))
         Assert.Equal("127.0.0.1", adres.Host)
-        Dim pliki As New Dictionary(Of String, String) From {{adres.AbsolutePath, "<MelreDex><Wersja>162</Wersja><Plik>MelreDex.exe</Plik></MelreDex>"}, {"/MelreDex.exe", "nowy program"}}
+        Dim serwer = IO.Directory.CreateDirectory(IO.Path.Combine(ProgramFixture.Katalog, "serwer")).FullName
+        IO.File.WriteAllText(IO.Path.Combine(serwer, IO.Path.GetFileName(adres.AbsolutePath)), "<MelreDex><Wersja>162</Wersja><Plik>MelreDex.exe</Plik></MelreDex>")
+        IO.File.WriteAllText(IO.Path.Combine(serwer, "MelreDex.exe"), "nowy program")
         Dim kat = IO.Directory.CreateDirectory(IO.Path.Combine(ProgramFixture.Katalog, "wersja")).FullName
         Dim pic = P.Okno.pic_NowaWersja
-        Using serwer As New Net.HttpListener
-            serwer.Prefixes.Add(adres.GetLeftPart(UriPartial.Authority) & "/")
-            serwer.Start()
-            Dim watek As New Threading.Thread(
-                Sub()
-                    While serwer.IsListening
-                        Try
-                            Dim z = serwer.GetContext()
-                            Dim b = Text.Encoding.UTF8.GetBytes(pliki(z.Request.Url.AbsolutePath))
-                            z.Response.OutputStream.Write(b, 0, b.Length)
-                            z.Response.Close()
-                        Catch
-                        End Try
-                    End While
-                End Sub) With {.IsBackground = True}
-            watek.Start()
+        ' Serwer plików jak stubs/update w README (osobny proces: HttpListener w procesie testów wywraca Mono).
+        Dim python = Process.Start(New ProcessStartInfo("python3", "-m http.server " & adres.Port & " --bind 127.0.0.1 --directory """ & serwer & """") With {.UseShellExecute = False, .RedirectStandardError = True})
+        Try
+            Assert.True(ProgramFixture.Czekaj(Function() Dziala(adres), 10))
             P.Okno.NowaWersja.SetUpPictureNewVersion(Nothing)
             Assert.True(ProgramFixture.Czekaj(Function() pic.Visible, 15))
             Assert.NotNull(pic.Image)
             Assert.True(P.Okno.NowaWersja.DownloadUpdateFiles("", kat, Nothing))
             Assert.Equal("nowy program", IO.File.ReadAllText(IO.Path.Combine(kat, "MelreDex.exe.new")))
-        End Using
+        Finally
+            python.Kill()
+        End Try
         P.Okno.NowaWersja.SetUpPictureNewVersion(Nothing)
         Assert.False(ProgramFixture.Czekaj(Function() pic.Visible, 3))
     End Sub
+
+    Private Shared Function Dziala(adres As Uri) As Boolean
+        Try
+            Using New Net.Sockets.TcpClient(adres.Host, adres.Port)
+                Return True
+            End Using
+        Catch ex As Net.Sockets.SocketException
+            Return False
+        End Try
+    End Function
 End Class
