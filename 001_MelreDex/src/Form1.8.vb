@@ -138,11 +138,11 @@ Partial Public Class Form1
                             Case 131072, 131073, 131074
                                 ' Only an "FS_" or "KFS_" prefix right after a path separator is
                                 ' swapped, giving "FV_" for invoices and "KV_" for corrections.
-                                FilePath = FilePath.Replace("\FS_", "\FV_")
+                                FilePath = FilePath.Replace(Path.DirectorySeparatorChar & "FS_", Path.DirectorySeparatorChar & "FV_")
                             Case 393216
-                                FilePath = FilePath.Replace("\KFS_", "\KV_")
+                                FilePath = FilePath.Replace(Path.DirectorySeparatorChar & "KFS_", Path.DirectorySeparatorChar & "KV_")
                             Case 1048576, 1048577
-                                FilePath = FilePath.Replace("\ZK_", "\ZM_")
+                                FilePath = FilePath.Replace(Path.DirectorySeparatorChar & "ZK_", Path.DirectorySeparatorChar & "ZM_")
 
                         End Select
 

@@ -59,13 +59,13 @@ Public Class EksportTests
     <Fact>
     Public Sub KamsoftXml_PlikNaFaktureIKorekte_WTrybieDostawIZTransformata()
         Form1.konf.VMoney1 = 3 : Form1.konf.VBool7 = True
-        File.WriteAllText(Path.Combine(Katalog, "FS_2_2026.xml"), "stary")
+        File.WriteAllText(Path.Combine(Katalog, "FV_2_2026.xml"), "stary")
 
         Assert.Equal("", String.Join("|", Generuj(4, "FS 2/2026", "FS 3/2026", "KFS 1/2026")))
 
-        Assert.Equal({"FS_2_2026.xml", "FS_2_2026_kopia.xml", "FS_3_2026.xml", "KFS_1_2026.xml"}, Pliki())
-        Assert.Equal("stary", File.ReadAllText(Path.Combine(Katalog, "FS_2_2026.xml")))
-        Dim fs2 As XmlDocument = Wczytaj("FS_2_2026_kopia.xml"), fs3 As XmlDocument = Wczytaj("FS_3_2026.xml"), kfs As XmlDocument = Wczytaj("KFS_1_2026.xml")
+        Assert.Equal({"FV_2_2026.xml", "FV_2_2026_kopia.xml", "FV_3_2026.xml", "KV_1_2026.xml"}, Pliki())
+        Assert.Equal("stary", File.ReadAllText(Path.Combine(Katalog, "FV_2_2026.xml")))
+        Dim fs2 As XmlDocument = Wczytaj("FV_2_2026_kopia.xml"), fs3 As XmlDocument = Wczytaj("FV_3_2026.xml"), kfs As XmlDocument = Wczytaj("KV_1_2026.xml")
         Assert.Equal("xsl:stylesheet", fs2.DocumentElement.Name)
         Assert.Equal("xsl:template", fs2.DocumentElement.LastChild.Name)
         ' FS 2: nabywca = odbiorca i sprzedawca; pozycja 3 z dwóch dostaw daje 5 wierszy w trybie 3; dwie stawki VAT
@@ -189,9 +189,9 @@ Public Class EksportTests
         Assert.Equal(2, wiadomosci.Count)
         Dim doApteki = Assert.Single(wiadomosci, Function(w) w.Contains("To: apteka@lipy.example <SMTP:apteka@lipy.example>"))
         Dim doHurtowni = Assert.Single(wiadomosci, Function(w) w.Contains("To: biuro@hurtmed.example <SMTP:biuro@hurtmed.example>"))
-        Assert.Equal({"Attachment: " & Path.Combine(Katalog, "FS_2_2026.xml") & " (FS_2_2026.xml)", "Attachment: " & Path.Combine(Katalog, "FS_5_2026.xml") & " (FS_5_2026.xml)"},
+        Assert.Equal({"Attachment: " & Path.Combine(Katalog, "FV_2_2026.xml") & " (FV_2_2026.xml)", "Attachment: " & Path.Combine(Katalog, "FV_5_2026.xml") & " (FV_5_2026.xml)"},
                      doApteki.Where(Function(l) l.StartsWith("Attachment:")).OrderBy(Function(l) l))
-        Assert.Equal({"Attachment: " & Path.Combine(Katalog, "FS_3_2026.xml") & " (FS_3_2026.xml)"}, doHurtowni.Where(Function(l) l.StartsWith("Attachment:")))
+        Assert.Equal({"Attachment: " & Path.Combine(Katalog, "FV_3_2026.xml") & " (FV_3_2026.xml)"}, doHurtowni.Where(Function(l) l.StartsWith("Attachment:")))
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose

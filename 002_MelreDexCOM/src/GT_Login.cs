@@ -14,7 +14,7 @@ namespace MelreDex_COM
 	{
 		private const string RegUzytkownik = "LoginGT_Uzytkownik";
 
-		/// <summary>Id wybranego użytkownika GT; -1 po anulowaniu lub przy złym haśle.</summary>
+		/// <summary>Id wybranego użytkownika GT; -1 po anulowaniu (złe hasło zostawia okno otwarte).</summary>
 		public int fmResult = -1;
 
 		private readonly ComboBox cmb_Uzytkownik = new ComboBox();
@@ -151,7 +151,13 @@ namespace MelreDex_COM
 					}
 				}
 				else
+				{
+					// Złe hasło: okno zostaje otwarte do ponownej próby.
 					Wspolne_RALSAZA.blad("~Nieprawidłowe hasło użytkownika " + u.NazwiskoImie + ".");
+					tx_Haslo.Clear();
+					tx_Haslo.Focus();
+					return;
+				}
 			}
 			DialogResult = fmResult >= 0 ? DialogResult.OK : DialogResult.Cancel;
 			Close();
