@@ -103,13 +103,12 @@ Partial Public Class Form1
                     Dim ceny_CenaPoRabacie As Decimal
                     ceny_CenaPoRabacie = row_poz!ob_CenaNettoPoR
                     ' The "#0.00" format always gives at least one integer digit and exactly two
-                    ' decimals, so 0.5 becomes 0.50. The decimal separator follows the current
-                    ' culture.
-                    node_7.AppendChild(XMLDok.CreateElement("PO_RABACIE_PLN")).AppendChild(XMLDok.CreateTextNode(ceny_CenaPoRabacie.ToString("#0.00").Replace(", ", ".")))
+                    ' decimals, so 0.5 becomes 0.50. A comma decimal separator becomes a dot.
+                    node_7.AppendChild(XMLDok.CreateElement("PO_RABACIE_PLN")).AppendChild(XMLDok.CreateTextNode(ceny_CenaPoRabacie.ToString("#0.00").Replace(",", ".")))
 
                     il_ilosc = row_poz!IloscJMPozycji
                     ' Quantity uses three decimals, so 2 becomes 2.000.
-                    node_4.AppendChild(XMLDok.CreateElement("ILOSC")).AppendChild(XMLDok.CreateTextNode(il_ilosc.ToString("#0.000").Replace(", ", ".")))
+                    node_4.AppendChild(XMLDok.CreateElement("ILOSC")).AppendChild(XMLDok.CreateTextNode(il_ilosc.ToString("#0.000").Replace(",", ".")))
 
                     il_jm = If(IsDBNull(row_poz!JMPozycji), "", Strings.Left(row_poz!JMPozycji.ToString, 10))
                     For Each ZZ As String In ZnakiZabronione
@@ -137,8 +136,8 @@ Partial Public Class Form1
                 ' on it, and the whole document is rejected.
                 VatWalutowy = CType(row!vt_WartVat.ToString, Decimal)
                 VtNetto = CType(row!vt_WartNetto.ToString, Decimal)
-                node_4.AppendChild(XMLDok.CreateElement("NETTO")).AppendChild(XMLDok.CreateTextNode(VtNetto.ToString("#0.00").Replace(", ", ".")))
-                node_4.AppendChild(XMLDok.CreateElement("VAT_WAL")).AppendChild(XMLDok.CreateTextNode(VatWalutowy.ToString("#0.00").Replace(", ", ".")))
+                node_4.AppendChild(XMLDok.CreateElement("NETTO")).AppendChild(XMLDok.CreateTextNode(VtNetto.ToString("#0.00").Replace(",", ".")))
+                node_4.AppendChild(XMLDok.CreateElement("VAT_WAL")).AppendChild(XMLDok.CreateTextNode(VatWalutowy.ToString("#0.00").Replace(",", ".")))
             Next
             ' An empty ATRYBUTY element is always written after the VAT table.
             node_1.AppendChild(XMLDok.CreateElement("ATRYBUTY"))
@@ -322,9 +321,9 @@ Partial Public Class Form1
                         zaznacz = CType(row.Cells("Zaznacz").Value, Boolean)
                     End If
                     zaznacz = Not zaznacz
+                    row.Cells("Zaznacz").Value = zaznacz
                 End If
             End If
-            row.Cells("Zaznacz").Value = zaznacz
         Next
 
         ' Redraws column 0 of every row so the changed values show.

@@ -179,7 +179,7 @@ Partial Public Class Form1
         Try
             ' The file name is built from the buyer code, the supplier code and a timestamp down
             ' to milliseconds.
-            Plik = Path.Combine(tx_katalog.Text.Trim, OdbiorcaKod & "-" & konf.VStr2 & "-" & Date.Now.ToString("yyyyMMdd-HHmmssfff") & ".xml")
+            Plik = Path.Combine(tx_katalog.Text.Trim, ReplaceCharFileName(OdbiorcaKod) & "-" & konf.VStr2 & "-" & Date.Now.ToString("yyyyMMdd-HHmmssfff") & ".xml")
             xmldoc.Save(Plik)
             ' The pause keeps the millisecond timestamp in the next export's file name different
             ' from this one.
@@ -236,7 +236,7 @@ Partial Public Class Form1
         If jme = "KRT" Or jme = "KRT." Then resu = "OP" 'w tarkusie jest krata ale klient nie moze stworzyc
         If jme = "KM" Or jme = "KMT" Or jme = "KM." Then resu = "KM"
 
-        Return resu.ToUpper.Trim
+        Return resu.Trim
     End Function
 
     ''' <summary>

@@ -375,7 +375,7 @@ Partial Public Class Form1
         Me.Size = New System.Drawing.Size(If(Me.Size.Width < ileW, ileW, Me.Size.Width), If(Me.Size.Height < ileH, ileH, Me.Size.Height))
         ' The form is centred inside the working area size; with 1920 and 1536 the left edge is at
         ' (1920 - 1536) / 2 = 192.
-        Me.Location = New System.Drawing.Point(CInt(Int((ile.Width - Me.Size.Width) / 2.0R)), CInt(Int((ile.Height - Me.Size.Height) / 2.0R)))
+        Me.Location = New System.Drawing.Point(ile.X + CInt(Int((ile.Width - Me.Size.Width) / 2.0R)), ile.Y + CInt(Int((ile.Height - Me.Size.Height) / 2.0R)))
 
         Try
             ' Argument 0 is the executable path, so StartowyDir becomes its folder. If that fails,

@@ -300,6 +300,8 @@ Partial Public Class Form1
                     moj_grafika.DrawImage(wstawImage, 0, 0, RectImage, GraphicsUnit.Pixel)
                     moj_grafika.Dispose()
                 Next
+                tloGrafiki.Dispose()
+                wstawImage.Dispose()
 
             Else
                 blad("Błąd ładowania obrazków flagi.bmp")
@@ -325,6 +327,8 @@ Partial Public Class Form1
                     moj_grafika.DrawImage(wstawImage, 0, 0, RectImage, GraphicsUnit.Pixel)
                     moj_grafika.Dispose()
                 Next
+                tloGrafiki.Dispose()
+                wstawImage.Dispose()
 
             Else
                 blad("Błąd ładowania obrazków sgt_dokTyp.bmp")
@@ -349,6 +353,8 @@ Partial Public Class Form1
                     moj_grafika.DrawImage(wstawImage, 0, 0, RectImage, GraphicsUnit.Pixel)
                     moj_grafika.Dispose()
                 Next
+                tloGrafiki.Dispose()
+                wstawImage.Dispose()
 
             Else
                 blad("Błąd ładowania obrazków sgt_dokStatus.bmp")

@@ -294,6 +294,8 @@ Partial Public Class Form1
                 Next
             End If
             dgv_dok.Focus()
+        Else
+            PrgInit = True
         End If
         Me.Cursor = Cursors.Default
         Application.DoEvents()

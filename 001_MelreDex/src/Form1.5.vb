@@ -195,7 +195,7 @@ Partial Public Class Form1
             TypDokDodaj(393217)
         End If
 
-        Problem = cmbM_RodzjaEksp.Init(lk_RodzajEksportu, False, "(dowolny)", False, "(brak)", False)
+        If Problem Then Problem = cmbM_RodzjaEksp.Init(lk_RodzajEksportu, False, "(dowolny)", False, "(brak)", False)
         If Problem Then
             For Each poz In RodzajEksportow
                 cmbM_RodzjaEksp.Dodaj(poz.NazwaPola, poz.IDPola, False, Nothing, "")

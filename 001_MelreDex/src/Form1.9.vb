@@ -324,7 +324,7 @@ Partial Public Class Form1
             End If
             naglowekXML.AppendChild(xmlDoc.CreateElement("waluta")).AppendChild(xmlDoc.CreateTextNode(dVal))
             naglowekXML.AppendChild(xmlDoc.CreateElement("waluta-kurs")).AppendChild(xmlDoc.CreateTextNode(CDec(dwaVal).ToString("0.0000").Replace(",", ".")))
-            If dwaVal <> 1 OrElse String.Compare(dVal, "PLN") <> 1 Then
+            If dwaVal <> 1 OrElse String.Compare(dVal, "PLN") <> 0 Then
                 If Not IsDBNull(drD("dok_WalutaDataKursu")) AndAlso drD("dok_WalutaDataKursu") > #1/1/2000# Then
                     dVal1 = drD("dok_WalutaDataKursu")
                     naglowekXML.AppendChild(xmlDoc.CreateElement("waluta-kurs-data")).AppendChild(xmlDoc.CreateTextNode(dVal1.ToString("yyyy-MM-dd")))
@@ -355,25 +355,25 @@ Partial Public Class Form1
                 End If
                 pozycjaXML.AppendChild(xmlDoc.CreateElement("id-towaru")).AppendChild(xmlDoc.CreateTextNode(drP("tw_id").ToString))
                 If Korekta Then
-                    If dwaVal = 1 AndAlso String.Compare(dVal, "PLN") = 1 Then
+                    If dwaVal = 1 AndAlso String.Compare(dVal, "PLN") = 0 Then
                         tVal = CDec(drP("CenaNettoPo"))
                     Else
                         tVal = CDec(drP("CenaWalNettoPo"))
                     End If
                     pozycjaXML.AppendChild(xmlDoc.CreateElement("cena-netto-bu")).AppendChild(xmlDoc.CreateTextNode(tVal.ToString("0.00").Replace(",", ".")))
-                    If dwaVal = 1 AndAlso String.Compare(dVal, "PLN") = 1 Then
+                    If dwaVal = 1 AndAlso String.Compare(dVal, "PLN") = 0 Then
                         tVal = CDec(drP("CenaNettoPrzed"))
                     Else
                         tVal = CDec(drP("CenaWalNettoPrzed"))
                     End If
                     pozycjaXML.AppendChild(xmlDoc.CreateElement("cena-netto-bu-przed-kor")).AppendChild(xmlDoc.CreateTextNode(tVal.ToString("0.00").Replace(",", ".")))
-                    If dwaVal = 1 AndAlso String.Compare(dVal, "PLN") = 1 Then
+                    If dwaVal = 1 AndAlso String.Compare(dVal, "PLN") = 0 Then
                         tVal = CDec(drP("CenaNettoPoRPo"))
                     Else
                         tVal = CDec(drP("CenaWalNettoPoRPo"))
                     End If
                     pozycjaXML.AppendChild(xmlDoc.CreateElement("cena-netto")).AppendChild(xmlDoc.CreateTextNode(tVal.ToString("0.00").Replace(",", ".")))
-                    If dwaVal = 1 AndAlso String.Compare(dVal, "PLN") = 1 Then
+                    If dwaVal = 1 AndAlso String.Compare(dVal, "PLN") = 0 Then
                         tVal = CDec(drP("CenaNettoPoRPrzed"))
                     Else
                         tVal = CDec(drP("CenaWalNettoPoRPrzed"))
@@ -397,25 +397,25 @@ Partial Public Class Form1
                     End If
                     pozycjaXML.AppendChild(xmlDoc.CreateElement("wartosc-netto")).AppendChild(xmlDoc.CreateTextNode(fWartNettoPo.ToString("0.00").Replace(",", ".")))
                     pozycjaXML.AppendChild(xmlDoc.CreateElement("wartosc-netto-przed-kor")).AppendChild(xmlDoc.CreateTextNode(fWartNettoPrz.ToString("0.00").Replace(",", ".")))
-                    If dwaVal = 1 AndAlso String.Compare(dVal, "PLN") = 1 Then
+                    If dwaVal = 1 AndAlso String.Compare(dVal, "PLN") = 0 Then
                         tVal = CDec(drP("CenaBruttoPo"))
                     Else
                         tVal = CDec(drP("CenaWalBruttoPo"))
                     End If
                     pozycjaXML.AppendChild(xmlDoc.CreateElement("cena-brutto-bu")).AppendChild(xmlDoc.CreateTextNode(tVal.ToString("0.00").Replace(",", ".")))
-                    If dwaVal = 1 AndAlso String.Compare(dVal, "PLN") = 1 Then
+                    If dwaVal = 1 AndAlso String.Compare(dVal, "PLN") = 0 Then
                         tVal = CDec(drP("CenaBruttoPrzed"))
                     Else
                         tVal = CDec(drP("CenaWalBruttoPrzed"))
                     End If
                     pozycjaXML.AppendChild(xmlDoc.CreateElement("cena-brutto-bu-przed-kor")).AppendChild(xmlDoc.CreateTextNode(tVal.ToString("0.00").Replace(",", ".")))
-                    If dwaVal = 1 AndAlso String.Compare(dVal, "PLN") = 1 Then
+                    If dwaVal = 1 AndAlso String.Compare(dVal, "PLN") = 0 Then
                         tVal = CDec(drP("CenaBruttoPoRPo"))
                     Else
                         tVal = CDec(drP("CenaWalBruttoPoRPo"))
                     End If
                     pozycjaXML.AppendChild(xmlDoc.CreateElement("cena-brutto")).AppendChild(xmlDoc.CreateTextNode(tVal.ToString("0.00").Replace(",", ".")))
-                    If dwaVal = 1 AndAlso String.Compare(dVal, "PLN") = 1 Then
+                    If dwaVal = 1 AndAlso String.Compare(dVal, "PLN") = 0 Then
                         tVal = CDec(drP("CenaBruttoPoRPrzed"))
                     Else
                         tVal = CDec(drP("CenaWalBruttoPoRPrzed"))
@@ -423,7 +423,7 @@ Partial Public Class Form1
                     pozycjaXML.AppendChild(xmlDoc.CreateElement("cena-brutto-przed-kor")).AppendChild(xmlDoc.CreateTextNode(tVal.ToString("0.00").Replace(",", ".")))
                     pozycjaXML.AppendChild(xmlDoc.CreateElement("wartosc-brutto")).AppendChild(xmlDoc.CreateTextNode(fWartBruttoPo.ToString("0.00").Replace(",", ".")))
                     pozycjaXML.AppendChild(xmlDoc.CreateElement("wartosc-brutto-przed-kor")).AppendChild(xmlDoc.CreateTextNode(fWartBruttoPrz.ToString("0.00").Replace(",", ".")))
-                    pozycjaXML.AppendChild(xmlDoc.CreateElement("rodzaj-ceny")).AppendChild(xmlDoc.CreateTextNode(If(Brutto, "N", "B")))
+                    pozycjaXML.AppendChild(xmlDoc.CreateElement("rodzaj-ceny")).AppendChild(xmlDoc.CreateTextNode(If(Brutto, "B", "N")))
                     fIloscVal = CDec(drP("IloscPo"))
                     ' Quantities are written with five decimal places, amounts with two.
                     pozycjaXML.AppendChild(xmlDoc.CreateElement("ilosc")).AppendChild(xmlDoc.CreateTextNode(fIloscVal.ToString("0.00000").Replace(",", ".")))
@@ -436,13 +436,13 @@ Partial Public Class Form1
                     pozycjaXML.AppendChild(xmlDoc.CreateElement("wartosc-vat-przed-kor")).AppendChild(xmlDoc.CreateTextNode(fWartVatPrz.ToString("0.00").Replace(",", ".")))
 
                 Else
-                    If dwaVal = 1 AndAlso String.Compare(dVal, "PLN") = 1 Then
+                    If dwaVal = 1 AndAlso String.Compare(dVal, "PLN") = 0 Then
                         tVal = CDec(drP("ob_CenaNetto"))
                     Else
                         tVal = CDec(drP("ob_CenaWalNetto"))
                     End If
                     pozycjaXML.AppendChild(xmlDoc.CreateElement("cena-netto-bu")).AppendChild(xmlDoc.CreateTextNode(tVal.ToString("0.00").Replace(",", ".")))
-                    If dwaVal = 1 AndAlso String.Compare(dVal, "PLN") = 1 Then
+                    If dwaVal = 1 AndAlso String.Compare(dVal, "PLN") = 0 Then
                         tVal = CDec(drP("ob_CenaNettoPoR"))
                     Else
                         tVal = CDec(drP("ob_CenaWalNettoPoR"))
@@ -461,8 +461,8 @@ Partial Public Class Form1
                             fWartBruttoPo = CDec(drP("ob_WartBruttoPoR"))
                             fWartVatPo = fWartBruttoPo - fWartNettoPo
                         Else
-                            fWartNettoPo = CDec(drP("ob_CenaWalNettoPoR"))
-                            fWartBruttoPo = CDec(drP("ob_CenaWalBruttoPoR"))
+                            fWartNettoPo = CDec(drP("ob_WartWalNettoPoR"))
+                            fWartBruttoPo = CDec(drP("ob_WartWalBruttoPoR"))
                             fWartVatPo = fWartBruttoPo - fWartNettoPo
                         End If
                     Else
@@ -479,20 +479,20 @@ Partial Public Class Form1
                         End If
                     End If
                     pozycjaXML.AppendChild(xmlDoc.CreateElement("wartosc-netto")).AppendChild(xmlDoc.CreateTextNode(fWartNettoPo.ToString("0.00").Replace(",", ".")))
-                    If dwaVal = 1 AndAlso String.Compare(dVal, "PLN") = 1 Then
+                    If dwaVal = 1 AndAlso String.Compare(dVal, "PLN") = 0 Then
                         tVal = CDec(drP("ob_CenaBrutto"))
                     Else
                         tVal = CDec(drP("ob_CenaWalBrutto"))
                     End If
                     pozycjaXML.AppendChild(xmlDoc.CreateElement("cena-brutto-bu")).AppendChild(xmlDoc.CreateTextNode(tVal.ToString("0.00").Replace(",", ".")))
-                    If dwaVal = 1 AndAlso String.Compare(dVal, "PLN") = 1 Then
+                    If dwaVal = 1 AndAlso String.Compare(dVal, "PLN") = 0 Then
                         tVal = CDec(drP("ob_CenaBruttoPoR"))
                     Else
                         tVal = CDec(drP("ob_CenaWalBruttoPoR"))
                     End If
                     pozycjaXML.AppendChild(xmlDoc.CreateElement("cena-brutto")).AppendChild(xmlDoc.CreateTextNode(tVal.ToString("0.00").Replace(",", ".")))
                     pozycjaXML.AppendChild(xmlDoc.CreateElement("wartosc-brutto")).AppendChild(xmlDoc.CreateTextNode(fWartBruttoPo.ToString("0.00").Replace(",", ".")))
-                    pozycjaXML.AppendChild(xmlDoc.CreateElement("rodzaj-ceny")).AppendChild(xmlDoc.CreateTextNode(If(Brutto, "N", "B")))
+                    pozycjaXML.AppendChild(xmlDoc.CreateElement("rodzaj-ceny")).AppendChild(xmlDoc.CreateTextNode(If(Brutto, "B", "N")))
                     pozycjaXML.AppendChild(xmlDoc.CreateElement("ilosc")).AppendChild(xmlDoc.CreateTextNode(fIloscVal.ToString("0.00000").Replace(",", ".")))
                     pozycjaXML.AppendChild(xmlDoc.CreateElement("jednostka-miary")).AppendChild(xmlDoc.CreateTextNode(drP("JMPozycji")))
                     pozycjaXML.AppendChild(xmlDoc.CreateElement("stawka-vat")).AppendChild(xmlDoc.CreateTextNode(drP("vat_symbol").ToString.Trim))
@@ -560,17 +560,17 @@ Partial Public Class Form1
                 End If
                 tVal = Math.Round(CDec(fWartVatPo / dwaVal), 2)
                 stawkaXML.AppendChild(xmlDoc.CreateElement("wartosc-vat")).AppendChild(xmlDoc.CreateTextNode(tVal.ToString("0.00").Replace(",", ".")))
-                If dwaVal <> 1 OrElse String.Compare(dVal, "PLN") <> 1 Then
+                If dwaVal <> 1 OrElse String.Compare(dVal, "PLN") <> 0 Then
                     stawkaXML.AppendChild(xmlDoc.CreateElement("wartosc-vat-pln")).AppendChild(xmlDoc.CreateTextNode(fWartVatPo.ToString("0.00").Replace(",", ".")))
                 End If
                 tVal = Math.Round(CDec(fWartNettoPo / dwaVal), 2)
                 stawkaXML.AppendChild(xmlDoc.CreateElement("wartosc-netto")).AppendChild(xmlDoc.CreateTextNode(tVal.ToString("0.00").Replace(",", ".")))
-                If dwaVal <> 1 OrElse String.Compare(dVal, "PLN") <> 1 Then
+                If dwaVal <> 1 OrElse String.Compare(dVal, "PLN") <> 0 Then
                     stawkaXML.AppendChild(xmlDoc.CreateElement("wartosc-netto-pln")).AppendChild(xmlDoc.CreateTextNode(fWartNettoPo.ToString("0.00").Replace(",", ".")))
                 End If
                 tVal = Math.Round(CDec(fWartBruttoPo / dwaVal), 2)
                 stawkaXML.AppendChild(xmlDoc.CreateElement("wartosc-brutto")).AppendChild(xmlDoc.CreateTextNode(tVal.ToString("0.00").Replace(",", ".")))
-                If dwaVal <> 1 OrElse String.Compare(dVal, "PLN") <> 1 Then
+                If dwaVal <> 1 OrElse String.Compare(dVal, "PLN") <> 0 Then
                     stawkaXML.AppendChild(xmlDoc.CreateElement("wartosc-brutto-pln")).AppendChild(xmlDoc.CreateTextNode(fWartBruttoPo.ToString("0.00").Replace(",", ".")))
                 End If
             Next

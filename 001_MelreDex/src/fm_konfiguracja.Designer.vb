@@ -508,7 +508,7 @@ Partial Class fm_konfiguracja
         'tx_EDI_ILNSprzed
         '
         Me.tx_EDI_ILNSprzed.Location = New System.Drawing.Point(280, 80)
-        Me.tx_EDI_ILNSprzed.MaxLength = 12
+        Me.tx_EDI_ILNSprzed.MaxLength = 13
         Me.tx_EDI_ILNSprzed.Name = "tx_EDI_ILNSprzed"
         Me.tx_EDI_ILNSprzed.Size = New System.Drawing.Size(318, 20)
         Me.tx_EDI_ILNSprzed.TabIndex = 4

@@ -61,9 +61,9 @@ Public Class EksportTests
         Form1.konf.VMoney1 = 3 : Form1.konf.VBool7 = True
         File.WriteAllText(Path.Combine(Katalog, "FV_2_2026.xml"), "stary")
 
-        Assert.Equal("", String.Join("|", Generuj(4, "FS 2/2026", "FS 3/2026", "KFS 1/2026")))
+        Assert.Equal("", String.Join("|", Generuj(4, "FS 2/2026", "FS 3/2026", "FS 4/2026", "KFS 1/2026")))
 
-        Assert.Equal({"FV_2_2026.xml", "FV_2_2026_kopia.xml", "FV_3_2026.xml", "KV_1_2026.xml"}, Pliki())
+        Assert.Equal({"FV_2_2026.xml", "FV_2_2026_kopia.xml", "FV_3_2026.xml", "FV_4_2026.xml", "KV_1_2026.xml"}, Pliki())
         Assert.Equal("stary", File.ReadAllText(Path.Combine(Katalog, "FV_2_2026.xml")))
         Dim fs2 As XmlDocument = Wczytaj("FV_2_2026_kopia.xml"), fs3 As XmlDocument = Wczytaj("FV_3_2026.xml"), kfs As XmlDocument = Wczytaj("KV_1_2026.xml")
         Assert.Equal("xsl:stylesheet", fs2.DocumentElement.Name)
@@ -74,9 +74,16 @@ Public Class EksportTests
         Assert.Equal("5", fs2.GetElementsByTagName("liczba-poz")(0).InnerText)
         Assert.Equal(2, fs2.GetElementsByTagName("stawka").Count)
         Assert.Equal({"2", "3", "999999999"}, fs3.GetElementsByTagName("id-knt").Cast(Of XmlNode).Select(Function(n) n.InnerText).ToArray())
+        ' FS 2 w PLN po kursie 1 i w cenach netto: -pln tylko w nagłówku, nie w stawkach; rodzaj ceny N
+        Assert.Equal(1, fs2.GetElementsByTagName("wartosc-vat-pln").Count)
+        Assert.Equal({"N"}, fs2.GetElementsByTagName("rodzaj-ceny").Cast(Of XmlNode).Select(Function(n) n.InnerText).Distinct())
+        ' FS 4 w EUR (kurs 4,30) w trybie 3: wartości pozycji (po nagłówku) to ilość razy cena w walucie
+        Dim fs4 As XmlDocument = Wczytaj("FV_4_2026.xml")
+        Assert.Equal({"25.00", "120.00"}, fs4.GetElementsByTagName("wartosc-netto").Cast(Of XmlNode).Skip(1).Take(2).Select(Function(n) n.InnerText))
+        Assert.Equal(1, fs4.GetElementsByTagName("waluta-kurs-data").Count)
         Assert.Equal("T", kfs.GetElementsByTagName("czy-korekta")(0).InnerText)
         Assert.Equal("FS 2/2026", kfs.GetElementsByTagName("nr-faktury-oryginalu")(0).InnerText)
-        Assert.Equal("2:4,3:4,7:4", Log())
+        Assert.Equal("2:4,3:4,4:4,7:4", Log())
     End Sub
 
     Private Function Wczytaj(plik As String) As XmlDocument
@@ -103,7 +110,16 @@ Public Class EksportTests
 
     <Fact>
     Public Sub TarkusXml_PlikNaFakture_KorektaPominieta()
-        Dim k = Generuj(8, "FS 3/2026", "KFS 1/2026")
+        Przywroc.Add("UPDATE dbo.dok_Pozycja SET ob_Jm='op.' WHERE ob_Id=7")
+        Exec("UPDATE dbo.dok_Pozycja SET ob_Jm='m2' WHERE ob_Id=7")
+        Dim kultura = Threading.Thread.CurrentThread.CurrentCulture
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("pl-PL") ' przecinek dziesiętny
+        Dim k As List(Of String)
+        Try
+            k = Generuj(8, "FS 3/2026", "KFS 1/2026")
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = kultura
+        End Try
 
         Assert.Equal(1, k.Count)
         Assert.Contains("TARKUS", k(0))
@@ -113,6 +129,8 @@ Public Class EksportTests
         Assert.Equal("3/2026", d.GetElementsByTagName("NUMER_PELNY")(0).InnerText)
         Assert.Equal(2, d.GetElementsByTagName("POZYCJA").Count)
         Assert.Equal(2, d.GetElementsByTagName("LINIA_VAT").Count)
+        Assert.Equal({"12.50", "3.000", "Mx2"}, {"PO_RABACIE_PLN", "ILOSC", "JM"}.Select(Function(n) d.GetElementsByTagName(n)(0).InnerText))
+        Assert.DoesNotContain(",", d.SelectSingleNode("//TABELKA_VAT").InnerText)
         Assert.Equal("3:8", Log())
     End Sub
 
@@ -152,9 +170,11 @@ Public Class EksportTests
                      wynik.Select(Function(w) w.IDPola & " " & w.NazwaPola & " " & w.PoleSQL & " " & w.SlownikSelect))
         Assert.Equal("2:1,3:1", Log())
 
-        Generuj(2, "FS 2/2026")
+        Przywroc.Add("UPDATE dbo.pw_dane SET pwd_Tekst02='AP001' WHERE pwd_Id=1")
+        Exec("UPDATE dbo.pw_dane SET pwd_Tekst02='AP/001' WHERE pwd_Id=1") ' znak niedozwolony w nazwie pliku
+        Assert.Empty(Generuj(2, "FS 2/2026"))
 
-        Assert.Single(Pliki(), Function(f) f.StartsWith("AP001-DOSTAWCA1-"))
+        Assert.Single(Pliki(), Function(f) f.StartsWith("AP_001-DOSTAWCA1-"))
         Assert.Equal("2:1,2:2,3:1", Log())
 
         Form1.konf.VInt1 = 0 ' bez pola InterMarche kupujący bez kodu EDI dostaje swój komunikat

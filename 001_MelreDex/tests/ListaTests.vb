@@ -111,6 +111,20 @@ Public Class ListaTests
     End Sub
 
     <Fact>
+    Public Sub OdswiezeniePoBledzieZapytaniaZnowuWczytujeListe()
+        ListaPelna()
+        Try
+            Sql("ALTER TABLE dbo.sl_Kategoria RENAME TO sl_Kategoria_x")
+            Dim k = ProgramFixture.Komunikaty(Sub() P.Wywolaj("lk_Odswiez_LinkClicked", F.lk_Odswiez, Nothing))
+            Assert.Contains("Błąd przygotowania tabeli dokumentów", Assert.Single(k))
+        Finally
+            Sql("ALTER TABLE dbo.sl_Kategoria_x RENAME TO sl_Kategoria")
+        End Try
+        P.Wywolaj("lk_Odswiez_LinkClicked", F.lk_Odswiez, Nothing)
+        Assert.Equal(Wszystkie, Lista())
+    End Sub
+
+    <Fact>
     Public Sub SzukanieF8ZawezaListeAZaznaczanieDotyczyWidocznych()
         ListaPelna()
         P.Wywolaj("fm_WyborPozycjiDodanie_KeyDown", F, New KeyEventArgs(Keys.F8))
