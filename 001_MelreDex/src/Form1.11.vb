@@ -114,10 +114,10 @@ Partial Public Class Form1
                 Rabat = row("ob_Rabat")
                 VatProc = row("ob_VatProc")
 
-                ' dok_CenyTyp 0 reads gross source prices and any other value reads net ones. When
-                ' the exchange rate is anything but 1, the price in document currency is read
-                ' instead.
-                If RowDoc("dok_CenyTyp") = 0 Then
+                ' Any dok_CenyTyp other than 0 (gross-priced) reads gross source prices and 0 reads
+                ' net ones. When the exchange rate is anything but 1, the price in document
+                ' currency is read instead.
+                If RowDoc("dok_CenyTyp") <> 0 Then
                     If CenaWaluta = 1 Then
                         CennaBrutto = row("cenaPierwotnaBrutto")
                     Else

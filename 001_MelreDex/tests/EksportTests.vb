@@ -177,6 +177,11 @@ Public Class EksportTests
         Assert.Single(Pliki(), Function(f) f.StartsWith("AP_001-DOSTAWCA1-"))
         Assert.Equal("2:1,2:2,3:1", Log())
 
+        Przywroc.Add("UPDATE dbo.dok_Pozycja SET ob_VatId=4, ob_VatProc=0 WHERE ob_Id=9")
+        Exec("UPDATE dbo.dok_Pozycja SET ob_VatId=1, ob_VatProc=23 WHERE ob_Id=9") ' FS 4: EUR, ceny netto, pozycja z VAT 23%
+        Assert.Empty(Generuj(1, "FS 4/2026"))
+        Assert.Equal("2.50", Wczytaj(Pliki().Single(Function(f) f.StartsWith("4012345000009-"))).SelectSingleNode("//POZYCJA/CENA_NET").InnerText)
+
         Form1.konf.VInt1 = 0 ' bez pola InterMarche kupujący bez kodu EDI dostaje swój komunikat
         Assert.Contains("FSd 1/2026 brak kodu odbiorcy", Assert.Single(Generuj(2, "FSd 1/2026")))
     End Sub
