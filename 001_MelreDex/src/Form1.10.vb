@@ -5,16 +5,11 @@ Partial Public Class Form1
     Inherits System.Windows.Forms.Form
 
     Private Function fs_TarkusXML(ByVal DtDoc As DataTable, ByVal DtPoz As DataTable, ByVal DtVat As DataTable, ByVal PlikXML As String) As Boolean
-        Dim AktDataDok As Date = Today
-
         Dim ZnakiZabronione() As String = {"<", ">", ";", "&", "/", "%", "*"}
         ' If there is no header row, nothing is built or saved, and the caller gets False.
         If DtDoc.Rows.Count < 1 Then Return False
 
         Dim row_dok As DataRow = DtDoc.Rows(0)
-
-        Dim WalutaKurs As Decimal = 0
-        If Not IsDBNull(row_dok.Item("dok_WalutaKurs")) Then WalutaKurs = CType(row_dok.Item("dok_WalutaKurs"), Decimal)
 
         Dim XMLDok As New XmlDocument()
         Dim XMLDek As XmlDeclaration = XMLDok.CreateXmlDeclaration("1.0", "UTF-8", Nothing)
@@ -23,14 +18,14 @@ Partial Public Class Form1
         ' inserted before it afterwards, so that it ends up as the document's first node.
         Dim node_Tarkus As XmlElement = XMLDok.AppendChild(XMLDok.CreateElement("ROOT", "Tarkus"))
         XMLDok.InsertBefore(XMLDek, node_Tarkus)
-        Dim node_1 As XmlElement = node_Tarkus.AppendChild(XMLDok.CreateElement("DOKUMENT"))
-        Dim node_2 As XmlElement = node_1.AppendChild(XMLDok.CreateElement("NAGLOWEK"))
-        Dim node_Pozycje As XmlElement = node_1.AppendChild(XMLDok.CreateElement("POZYCJE"))
+        Dim node_Dokument As XmlElement = node_Tarkus.AppendChild(XMLDok.CreateElement("DOKUMENT"))
+        Dim node_Naglowek As XmlElement = node_Dokument.AppendChild(XMLDok.CreateElement("NAGLOWEK"))
+        Dim node_Pozycje As XmlElement = node_Dokument.AppendChild(XMLDok.CreateElement("POZYCJE"))
         Dim node_3 As XmlElement
         Dim node_4 As XmlElement
         Dim node_5 As XmlElement
-        Dim node_6 As XmlElement
-        Dim node_7 As XmlElement
+        Dim node_StawkaVat As XmlElement
+        Dim node_Ceny As XmlElement
 
         Dim tw_Symbol As String
         Dim tw_Nazwa As String
@@ -42,15 +37,15 @@ Partial Public Class Form1
 
         Try
             'Nagłówek faktury//////////////////////////////////////////////////////////
-            node_2.AppendChild(XMLDok.CreateElement("GENERATOR")).AppendChild(XMLDok.CreateTextNode("Tarkus"))
+            node_Naglowek.AppendChild(XMLDok.CreateElement("GENERATOR")).AppendChild(XMLDok.CreateTextNode("Tarkus"))
             ' Removes every "FS " in the full number, not only a leading one. For example, "FS
             ' 12/A" becomes "12/A".
-            node_2.AppendChild(XMLDok.CreateElement("NUMER_PELNY")).AppendChild(XMLDok.CreateTextNode(row_dok.Item("dok_NrPelny").ToString.Replace("FS ", "")))
+            node_Naglowek.AppendChild(XMLDok.CreateElement("NUMER_PELNY")).AppendChild(XMLDok.CreateTextNode(row_dok.Item("dok_NrPelny").ToString.Replace("FS ", "")))
             ' A DBNull in any of these date columns fails the CType cast. The catch then reports
             ' the error and no file is written.
-            node_2.AppendChild(XMLDok.CreateElement("DATA_WYSTAWIENIA")).AppendChild(XMLDok.CreateTextNode(dateconv(CType(row_dok.Item("dok_DataWyst"), Date), "-")))
-            node_2.AppendChild(XMLDok.CreateElement("DATA_OPERACJI")).AppendChild(XMLDok.CreateTextNode(dateconv(CType(row_dok.Item("dok_DataZakonczenia"), Date), "-")))
-            node_3 = node_2.AppendChild(XMLDok.CreateElement("PLATNOSC"))
+            node_Naglowek.AppendChild(XMLDok.CreateElement("DATA_WYSTAWIENIA")).AppendChild(XMLDok.CreateTextNode(dateconv(CType(row_dok.Item("dok_DataWyst"), Date), "-")))
+            node_Naglowek.AppendChild(XMLDok.CreateElement("DATA_OPERACJI")).AppendChild(XMLDok.CreateTextNode(dateconv(CType(row_dok.Item("dok_DataZakonczenia"), Date), "-")))
+            node_3 = node_Naglowek.AppendChild(XMLDok.CreateElement("PLATNOSC"))
             node_3.AppendChild(XMLDok.CreateElement("TERMIN")).AppendChild(XMLDok.CreateTextNode(dateconv(CType(row_dok.Item("dok_PlatTermin"), Date), "-")))
 
         Catch ex As Exception
@@ -89,7 +84,7 @@ Partial Public Class Form1
                     node_5.AppendChild(XMLDok.CreateElement("SWW")).AppendChild(XMLDok.CreateTextNode(tw_Pkwiu))
                     node_5.AppendChild(XMLDok.CreateElement("CN")).AppendChild(XMLDok.CreateTextNode(tw_CN))
 
-                    node_6 = node_4.AppendChild(XMLDok.CreateElement("STAWKA_VAT"))
+                    node_StawkaVat = node_4.AppendChild(XMLDok.CreateElement("STAWKA_VAT"))
 
                     vat_Symbol = row_poz!vat_symbol.ToString
                     ' DBNull.ToString gives an empty string, so a missing VAT symbol is also
@@ -97,14 +92,14 @@ Partial Public Class Form1
                     If String.IsNullOrEmpty(vat_Symbol) Then vat_Symbol = "NP"
 
 
-                    node_6.AppendChild(XMLDok.CreateElement("STAWKA")).AppendChild(XMLDok.CreateTextNode(vat_Symbol))
+                    node_StawkaVat.AppendChild(XMLDok.CreateElement("STAWKA")).AppendChild(XMLDok.CreateTextNode(vat_Symbol))
 
-                    node_7 = node_4.AppendChild(XMLDok.CreateElement("CENY")) 'ceny_Pozycje//////////////////////////////////////////////////////////////////////////////
+                    node_Ceny = node_4.AppendChild(XMLDok.CreateElement("CENY")) 'ceny_Pozycje//////////////////////////////////////////////////////////////////////////////
                     Dim ceny_CenaPoRabacie As Decimal
                     ceny_CenaPoRabacie = row_poz!ob_CenaNettoPoR
                     ' The "#0.00" format always gives at least one integer digit and exactly two
                     ' decimals, so 0.5 becomes 0.50. A comma decimal separator becomes a dot.
-                    node_7.AppendChild(XMLDok.CreateElement("PO_RABACIE_PLN")).AppendChild(XMLDok.CreateTextNode(ceny_CenaPoRabacie.ToString("#0.00").Replace(",", ".")))
+                    node_Ceny.AppendChild(XMLDok.CreateElement("PO_RABACIE_PLN")).AppendChild(XMLDok.CreateTextNode(ceny_CenaPoRabacie.ToString("#0.00").Replace(",", ".")))
 
                     il_ilosc = row_poz!IloscJMPozycji
                     ' Quantity uses three decimals, so 2 becomes 2.000.
@@ -123,7 +118,7 @@ Partial Public Class Form1
             Next
             ' The VAT summary comes from the DtVat parameter, which hides the shared field of the
             ' same name.
-            node_3 = node_1.AppendChild(XMLDok.CreateElement("TABELKA_VAT"))
+            node_3 = node_Dokument.AppendChild(XMLDok.CreateElement("TABELKA_VAT"))
 
             Dim VtNetto As Decimal
             Dim VatWalutowy As Decimal
@@ -140,7 +135,7 @@ Partial Public Class Form1
                 node_4.AppendChild(XMLDok.CreateElement("VAT_WAL")).AppendChild(XMLDok.CreateTextNode(VatWalutowy.ToString("#0.00").Replace(",", ".")))
             Next
             ' An empty ATRYBUTY element is always written after the VAT table.
-            node_1.AppendChild(XMLDok.CreateElement("ATRYBUTY"))
+            node_Dokument.AppendChild(XMLDok.CreateElement("ATRYBUTY"))
 
         Catch ex As Exception
             blad("Błąd tworzenia zawartości pozycji XML", ex, Nothing, Nothing)
@@ -160,10 +155,10 @@ Partial Public Class Form1
     End Function
 
     Private Sub bt_Email_Click(sender As Object, e As EventArgs) Handles bt_Email.Click
-        Dim w As MelreDex.SendFileTo.MAPI = Nothing
-        Dim ListaPlikow As String = ""
+        Dim Wiadomosc As MelreDex.SendFileTo.MAPI = Nothing
+        Dim ListaDokumentow As String = ""
         Dim NowyMail As Boolean = True
-        Dim ListaPlikow_Ost As String = ""
+        Dim AdresatGrupy As String = ""
         Dim DtListaPlikow As List(Of PolaWlasne) = GenerujPliki(bt_generuj)
 
         ' Sorting by recipient puts files for the same address next to each other, so each group
@@ -173,21 +168,21 @@ Partial Public Class Form1
         For k As Integer = 0 To DtListaPlikow.Count - 1
             With DtListaPlikow(k)
                 If NowyMail Then
-                    w = New MelreDex.SendFileTo.MAPI
+                    Wiadomosc = New MelreDex.SendFileTo.MAPI
                     ' With an empty recipient, the message opens without a To address.
-                    If Not String.IsNullOrEmpty(.PoleSQL) Then w.AddRecipientTo(.PoleSQL)
-                    ListaPlikow_Ost = .PoleSQL
+                    If Not String.IsNullOrEmpty(.PoleSQL) Then Wiadomosc.AddRecipientTo(.PoleSQL)
+                    AdresatGrupy = .PoleSQL
                     NowyMail = False
                 End If
-                w.AddAttachment(.NazwaPola)
-                ListaPlikow &= .SlownikSelect & NewLine(1)
+                Wiadomosc.AddAttachment(.NazwaPola)
+                ListaDokumentow &= .SlownikSelect & NewLine(1)
                 ' A group is closed on the last file, or when the next file's recipient differs
                 ' from the one that opened the group.
-                If k = DtListaPlikow.Count - 1 OrElse String.Compare(ListaPlikow_Ost, DtListaPlikow(k + 1).PoleSQL) <> 0 Then
+                If k = DtListaPlikow.Count - 1 OrElse String.Compare(AdresatGrupy, DtListaPlikow(k + 1).PoleSQL) <> 0 Then
                     ' A nonzero result from the popup stops the loop, and later groups are not
                     ' sent. DtPodmiot must hold at least one row.
-                    If w.SendMailPopup("Eksport elektroniczny faktur z firmy: " & DtPodmiot.Rows(0).Item("adr_nazwa").ToString, "Witam!" & NewLine(1) & "W załączeniu eksport faktur:" & NewLine(1) & ListaPlikow) <> 0 Then Exit For
-                    ListaPlikow = ""
+                    If Wiadomosc.SendMailPopup("Eksport elektroniczny faktur z firmy: " & DtPodmiot.Rows(0).Item("adr_nazwa").ToString, "Witam!" & NewLine(1) & "W załączeniu eksport faktur:" & NewLine(1) & ListaDokumentow) <> 0 Then Exit For
+                    ListaDokumentow = ""
                     NowyMail = True
                 End If
             End With
@@ -200,9 +195,7 @@ Partial Public Class Form1
     Private Function nFormat(ByVal n As Decimal) As String
         ' The value is cut to 11 characters. For example, 12345678.9 gives "12345678.90", but
         ' 123456789.5 gives "123456789.5".
-        Dim naz As String = Strings.Left(n.ToString("0.00").Replace(",", "."), 11)
-
-        Return naz
+        Return Strings.Left(n.ToString("0.00").Replace(",", "."), 11)
     End Function
 
     Private Sub ZakończToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles ZakończToolStripMenuItem.Click
@@ -258,8 +251,8 @@ Partial Public Class Form1
 
         If Not LicInfo.ReadLicenseDB(Myconn.SqlConn, False, "", False) Then Application.DoEvents() : End
 
-        ' The message shows the required version as "1." followed by 5700.
-        If Myconn.GTWersja < 5700 Then blad("Wersja GT starsza niż wymagana 1." & 5700.ToString & ". Dalsza praca nie możliwa.", Nothing, Nothing, Nothing) : Myconn.SqlConn.Close() : Application.DoEvents() : End
+        ' The message shows the required version as "1." followed by GTWersjaMin.
+        If Myconn.GTWersja < GTWersjaMin Then blad("Wersja GT starsza niż wymagana 1." & GTWersjaMin.ToString & ". Dalsza praca nie możliwa.", Nothing, Nothing, Nothing) : Myconn.SqlConn.Close() : Application.DoEvents() : End
 
         If Myconn.GTUserId = -1 Then 'Wczytywanie z dll (false jesli jest)
             Dim fm_logowanie As New GT_Login

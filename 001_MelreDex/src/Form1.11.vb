@@ -5,9 +5,7 @@ Imports System.Xml
 Partial Public Class Form1
     Inherits System.Windows.Forms.Form
 
-    Private Function fs_EDIxml(ByVal DtDoc As DataTable, ByVal DtDocO As DataTable, ByVal DtPoz As DataTable, ByRef Plik As String) As Boolean
-        Dim DtRabata As Date = Today
-
+    Private Function fs_EDIxml(ByVal DtDoc As DataTable, ByVal DtNabywca As DataTable, ByVal DtPoz As DataTable, ByRef Plik As String) As Boolean
         Dim xmldoc As XmlDocument = Nothing
         Dim xmlDeclaracja As XmlDeclaration
         Dim ZnakiZastrzezone As String() = {"<", ">", ";", "&", "/", "%", "*"}
@@ -20,21 +18,21 @@ Partial Public Class Form1
         Dim OdbiorcaKod As String
         Dim nazwaPoz As String
         Dim RowDoc As DataRow
-        Dim RowDocO As DataRow = Nothing
-        Dim CenaWaluta As Decimal = 1
+        Dim RowNabywca As DataRow = Nothing
+        Dim KursWaluty As Decimal = 1
         Dim CennaNetto As Decimal
         Dim CennaBrutto As Decimal
         Dim Rabat As Decimal
         Dim VatProc As Decimal
         Dim CNettoZRabatem As Decimal
-        Dim CBruttoZVatowc As Decimal
+        Dim CBruttoZRabatem As Decimal
         Dim RabatWartoscBrutto As Decimal
         Dim Ilosc As Decimal
-        Dim KOPercentValue As Decimal
+        Dim KO_Vat As Decimal
         Dim KO_Netto As Decimal
         Dim KodKNabywcy As String = "''"
 
-        ' The configured field's PoleSQL is the column name in the document row; DtDocO carries
+        ' The configured field's PoleSQL is the column name in the document row; DtNabywca carries
         ' the buyer code as GLN. konf and LSPolaKInterMarche must be set before this runs.
         Dim pole As Wspolne_RALSAZA.PolaWlasne = LSPolaKInterMarche.Find(Function(p) p.IDPola = konf.VInt1)
         If pole IsNot Nothing Then KodKNabywcy = pole.PoleSQL
@@ -43,11 +41,11 @@ Partial Public Class Form1
 
         OdbiorcaKod = ""
         RowDoc = DtDoc.Rows(0)
-        ' The buyer code comes from DtDocO (GLN) first and falls back to the InterMarche field of the document row. It is
+        ' The buyer code comes from DtNabywca (GLN) first and falls back to the InterMarche field of the document row. It is
         ' trimmed, and if it is still empty the export stops with an error.
-        If DtDocO.Rows.Count > 0 Then
-            RowDocO = DtDocO.Rows(0)
-            If Not IsDBNull(RowDocO("GLN")) Then OdbiorcaKod = RowDocO("GLN").ToString.Trim
+        If DtNabywca.Rows.Count > 0 Then
+            RowNabywca = DtNabywca.Rows(0)
+            If Not IsDBNull(RowNabywca("GLN")) Then OdbiorcaKod = RowNabywca("GLN").ToString.Trim
         End If
 
         If String.IsNullOrEmpty(OdbiorcaKod) Then
@@ -60,7 +58,7 @@ Partial Public Class Form1
 
 
         ' A DBNull exchange rate leaves the default of 1.
-        If Not IsDBNull(RowDoc("dok_WalutaKurs")) Then CenaWaluta = RowDoc("dok_WalutaKurs")
+        If Not IsDBNull(RowDoc("dok_WalutaKurs")) Then KursWaluty = RowDoc("dok_WalutaKurs")
 
         xmldoc = New XmlDocument
 
@@ -118,7 +116,7 @@ Partial Public Class Form1
                 ' net ones. When the exchange rate is anything but 1, the price in document
                 ' currency is read instead.
                 If RowDoc("dok_CenyTyp") <> 0 Then
-                    If CenaWaluta = 1 Then
+                    If KursWaluty = 1 Then
                         CennaBrutto = row("cenaPierwotnaBrutto")
                     Else
                         CennaBrutto = row("ob_CenaWaluta")
@@ -128,17 +126,17 @@ Partial Public Class Form1
                     ' VAT, 10% discount gives 10.00 net, 11.07 gross after discount, and 9.00 net
                     ' after discount.
                     CennaNetto = Math.Round(CennaBrutto * 100 / (100 + VatProc), 2)
-                    CBruttoZVatowc = Math.Round(CennaBrutto * (100 - Rabat) / 100, 2)
-                    CNettoZRabatem = Math.Round(CBruttoZVatowc / (1 + VatProc / 100), 2)
-                    RabatWartoscBrutto = Math.Round(Ilosc * CBruttoZVatowc, 2)
+                    CBruttoZRabatem = Math.Round(CennaBrutto * (100 - Rabat) / 100, 2)
+                    CNettoZRabatem = Math.Round(CBruttoZRabatem / (1 + VatProc / 100), 2)
+                    RabatWartoscBrutto = Math.Round(Ilosc * CBruttoZRabatem, 2)
 
 
                     ' Takes the VAT share out of the gross line value: gross × (1 −
                     ' 100/(100+VAT)). Example: 123.00 at 23% gives 23.00, so KO_Netto is 100.00.
-                    KOPercentValue = Math.Round((((RabatWartoscBrutto * (10000000 - ((10000000 / (100 + VatProc)) * 100))) / 10000000)), 2)
-                    KO_Netto = RabatWartoscBrutto - KOPercentValue
+                    KO_Vat = Math.Round((((RabatWartoscBrutto * (10000000 - ((10000000 / (100 + VatProc)) * 100))) / 10000000)), 2)
+                    KO_Netto = RabatWartoscBrutto - KO_Vat
                 Else
-                    If CenaWaluta = 1 Then
+                    If KursWaluty = 1 Then
                         CennaNetto = row("cenaPierwotna")
                     Else
                         CennaNetto = row("ob_CenaWaluta")
@@ -148,15 +146,14 @@ Partial Public Class Form1
                     ' from it. Example: 10.00 net, 10% discount, 23% VAT gives 9.00 and then
                     ' 11.07.
                     CNettoZRabatem = Math.Round(CennaNetto * (100 - Rabat) / 100, 2)
-                    CBruttoZVatowc = Math.Round(CNettoZRabatem * (1 + VatProc / 100), 2)
+                    CBruttoZRabatem = Math.Round(CNettoZRabatem * (1 + VatProc / 100), 2)
 
                     ' VAT is computed on the line net after it is rounded to 2 places. Example: 3
                     ' × 9.00 = 27.00, and at 23% that is 6.21.
-                    KOPercentValue = Math.Round(((((Math.Round((Ilosc * CNettoZRabatem), 2)) * VatProc) / 100)), 2)
+                    KO_Vat = Math.Round(((((Math.Round((Ilosc * CNettoZRabatem), 2)) * VatProc) / 100)), 2)
 
 
                     KO_Netto = Math.Round(Ilosc * CNettoZRabatem, 2)
-                    Dim sumkobrutto As Decimal = KO_Netto + KOPercentValue
 
                 End If
 
@@ -253,8 +250,7 @@ Partial Public Class Form1
     ''' so month 3 and day 7 give "03" and "07".
     ''' </summary>
     Private Function dateconv(ByVal p_in As Date, Optional ByVal Separator As String = ".") As String
-        Dim rrr As String = p_in.Year.ToString("0000").Trim & Separator & p_in.Month.ToString("00").Trim & Separator & p_in.Day.ToString("00").Trim
-        Return rrr
+        Return p_in.Year.ToString("0000").Trim & Separator & p_in.Month.ToString("00").Trim & Separator & p_in.Day.ToString("00").Trim
     End Function
     ''' <summary>
     ''' Quotes and every character Windows rejects in a file name become underscores.

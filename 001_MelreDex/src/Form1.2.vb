@@ -47,7 +47,7 @@ Partial Public Class Form1
 
         pg1.Visible = True
         pg1.Value = 0
-        Dim tx As String = lb_status.Text
+        Dim PoprzedniStatus As String = lb_status.Text
         lb_status.Text = "Eksport"
 
         'Ładuje listę dokumentów do wyeksportowania
@@ -63,7 +63,7 @@ Partial Public Class Form1
         If ListaDoEksp.Count = 0 Then
             'Nie zaznaczono dokumentów do eksportu
             Wspolne_RALSAZA.TipShowUni(ButtonGen, ToolTip1, "Nie zaznaczono dokumentów do eksportu", True, 1.5)
-            lb_status.Text = tx : pg1.Visible = False
+            lb_status.Text = PoprzedniStatus : pg1.Visible = False
             Return PlikError
         End If
 
@@ -92,7 +92,7 @@ Partial Public Class Form1
         Else
             Wspolne_RALSAZA.TipShowUni(bt_generuj, ToolTip1, "Błąd...", True, 1.5)
         End If
-        lb_status.Text = tx
+        lb_status.Text = PoprzedniStatus
         pg1.Visible = False
 
         Return PlikInfo
@@ -122,18 +122,18 @@ Partial Public Class Form1
         dir.Dispose()
     End Sub
     Private Function LoadDokHTypWybr(ByVal TypDok() As Integer) As List(Of StrDokTyp)
-        Dim temp As List(Of StrDokTyp) = New List(Of StrDokTyp)
+        Dim Wybrane As List(Of StrDokTyp) = New List(Of StrDokTyp)
         For Each DokID In TypDok
             ' The full type table is rebuilt for every requested id. The result follows the order
             ' of TypDok. The first match wins, and ids with no match are dropped.
             For Each ele In LoadDokHTypAll()
                 If ele.DokTypCombo = DokID Then
-                    temp.Add(ele)
+                    Wybrane.Add(ele)
                     Exit For
                 End If
             Next
         Next
-        Return temp
+        Return Wybrane
     End Function
     ''' <summary>
     ''' The id is appended only if it is not already present, so TypDok holds no duplicates. TypDok
@@ -141,20 +141,19 @@ Partial Public Class Form1
     ''' </summary>
     Private Sub TypDokDodaj(ByVal IdTyp As Integer)
         Dim dodaj As Boolean = True
-        Dim tmpint As Integer
+        Dim IloscTypow As Integer
         For Each ele In TypDok
             If ele = IdTyp Then
                 dodaj = False
             End If
         Next
         If dodaj Then
-            tmpint = TypDok.Length
-            Array.Resize(TypDok, tmpint + 1)
-            TypDok(tmpint) = IdTyp
+            IloscTypow = TypDok.Length
+            Array.Resize(TypDok, IloscTypow + 1)
+            TypDok(IloscTypow) = IdTyp
         End If
     End Sub
     Private Function InsertLogWysylka(ByVal SqlConn As SqlClient.SqlConnection, ByVal DokumentId As Integer, ByVal Rodzaj As Integer, ByVal Status As Integer, ByVal DataDoLogu As Date, Optional trans As SqlClient.SqlTransaction = Nothing) As Boolean
-        Dim ret As Boolean
         Dim sql As String
         ' One log row is written per document, tagged with ProgramNumer, the export kind and the
         ' status.
@@ -167,17 +166,15 @@ Partial Public Class Form1
         ' The flag is written by its own call before the log batch runs, so it is set even if the
         ' log insert then fails.
         If Status = 1 AndAlso konf.VInt7 > 0 Then UstawFlage(Myconn.SqlConn, DokumentId, konf.VInt7, trans)
-        ret = Wspolne_RALSAZA.sql_Exec(SqlConn, True, sql, "Błąd dodania do logu wysyłki informacji o dokumenci", trans, Nothing, 1500)
-        Return ret
+        Return Wspolne_RALSAZA.sql_Exec(SqlConn, True, sql, "Błąd dodania do logu wysyłki informacji o dokumenci", trans, Nothing, 1500)
     End Function
 
     Private Function UstawFlage(SqlConn As SqlClient.SqlConnection, DokId As Integer, FlagaId As Integer, Optional ByVal trans As SqlClient.SqlTransaction = Nothing) As Boolean
         Dim sql As String
-        Dim ret As Boolean
         Dim IdWart = -1
         Dim IdFlagi As Integer
         Dim IdGrupy As Integer
-        Dim twaly As Boolean = True
+        Dim Wykonaj As Boolean = True
 
         Dim DtPomoc As New DataTable
 
@@ -204,11 +201,10 @@ Partial Public Class Form1
                     sql += ",'Wyeksportowano: " & Wspolne_RALSAZA.dt2str(DateTime.Now, Wspolne_RALSAZA.Daty2StrEnum.DT2StrPolskaCzas) & "'," & Myconn.GTUserId.ToString & ",GETDATE())"
                 End If
             Else
-                twaly = False
+                Wykonaj = False
             End If
         End If
-        ret = Wspolne_RALSAZA.sql_Exec(Myconn.SqlConn, twaly, sql, Nothing, trans, Nothing, 1500)
-        Return ret
+        Return Wspolne_RALSAZA.sql_Exec(Myconn.SqlConn, Wykonaj, sql, Nothing, trans, Nothing, 1500)
     End Function
 
     Private Function LoadDokHTypAll() As List(Of StrDokTyp)
@@ -276,7 +272,7 @@ Partial Public Class Form1
         Return danedok
     End Function
 
-    Private Sub fm_WyborPozycjiDodanie_KeyDown(sender As Object, e As KeyEventArgs) Handles Me.KeyDown
+    Private Sub Form1_KeyDown(sender As Object, e As KeyEventArgs) Handles Me.KeyDown
         If e.KeyCode = Keys.F8 Then
             If PanelF8.Visible Then
                 bt_F8_Zamknij_Click(Nothing, Nothing)
@@ -296,12 +292,12 @@ Partial Public Class Form1
         If PrgInit Then UstawDGV()
     End Sub
 
-    Private Sub tx_F8_Click(sender As Object, e As EventArgs) Handles bt_F8_Czysc.Click
+    Private Sub bt_F8_Czysc_Click(sender As Object, e As EventArgs) Handles bt_F8_Czysc.Click
         tx_F8.Text = ""
         DtDok.DefaultView.RowFilter = ""
     End Sub
 
-    Private Sub tx_F8_TextChanged(sender As Object, e As KeyEventArgs) Handles tx_F8.KeyDown
+    Private Sub tx_F8_KeyDown(sender As Object, e As KeyEventArgs) Handles tx_F8.KeyDown
         If e.KeyCode = Keys.Enter Then
             ' SuppressKeyPress keeps Enter and Escape from also being handled as normal key
             ' presses by the form.
@@ -366,16 +362,16 @@ Partial Public Class Form1
     End Sub
     Private Sub MyBase_Load(sender As Object, e As EventArgs) Handles MyBase.Load
         NowaWersja.Init(Reg_Proj_Update_Url, Reg_Proj_XML, 7, True, PomocToolStripMenuItem, pg1, pic_NowaWersja, lb_status, WersjaUprawenien, Reg_Proj_Wersja_Int, "Subiekt", LicInfo)
-        Dim ile As Rectangle = Screen.GetWorkingArea(Me.Location)
+        Dim ObszarRoboczy As Rectangle = Screen.GetWorkingArea(Me.Location)
         ' The form is grown to at least 80% of the working area and never shrunk. On a 1920x1040
         ' area the minimum is 1536x832.
-        Dim ileW As Integer = CInt(Int(ile.Width * 0.8))
-        Dim ileH As Integer = CInt(Int(ile.Height * 0.8))
+        Dim MinSzerokosc As Integer = CInt(Int(ObszarRoboczy.Width * 0.8))
+        Dim MinWysokosc As Integer = CInt(Int(ObszarRoboczy.Height * 0.8))
 
-        Me.Size = New System.Drawing.Size(If(Me.Size.Width < ileW, ileW, Me.Size.Width), If(Me.Size.Height < ileH, ileH, Me.Size.Height))
+        Me.Size = New System.Drawing.Size(If(Me.Size.Width < MinSzerokosc, MinSzerokosc, Me.Size.Width), If(Me.Size.Height < MinWysokosc, MinWysokosc, Me.Size.Height))
         ' The form is centred inside the working area size; with 1920 and 1536 the left edge is at
         ' (1920 - 1536) / 2 = 192.
-        Me.Location = New System.Drawing.Point(ile.X + CInt(Int((ile.Width - Me.Size.Width) / 2.0R)), ile.Y + CInt(Int((ile.Height - Me.Size.Height) / 2.0R)))
+        Me.Location = New System.Drawing.Point(ObszarRoboczy.X + CInt(Int((ObszarRoboczy.Width - Me.Size.Width) / 2.0R)), ObszarRoboczy.Y + CInt(Int((ObszarRoboczy.Height - Me.Size.Height) / 2.0R)))
 
         Try
             ' Argument 0 is the executable path, so StartowyDir becomes its folder. If that fails,
@@ -443,14 +439,12 @@ Partial Public Class Form1
 
     Friend Shared Function GetRegDataI(ByVal RegName As String) As Integer
         Dim reg As New RegistryConfiguration(Reg_Proj_XML, False)
-        Dim tmp = reg.ReadRegConfigKey(RegName, -1999999999)
-        Return tmp
+        Return reg.ReadRegConfigKey(RegName, -1999999999)
     End Function
 
     Friend Shared Function GetRegDataS(ByVal RegName As String) As String
         Dim reg As New RegistryConfiguration(Reg_Proj_XML, False)
-        Dim tmp = reg.ReadRegConfigKey(RegName, "")
-        Return tmp
+        Return reg.ReadRegConfigKey(RegName, "")
     End Function
 
 

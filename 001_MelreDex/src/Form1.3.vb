@@ -9,7 +9,7 @@ Partial Public Class Form1
         ' The text starts empty, so a row without a flag or status writes an empty tooltip and
         ' clears the text it had before.
         Dim wiersz_tekst As String = ""
-        Dim _xml As Integer = 0
+        Dim NrObrazka As Integer = 0
         Dim wstaw_typ, wstaw_podtyp, wstaw_status, wstaw_statusEx As Integer
         
         
@@ -57,10 +57,10 @@ Partial Public Class Form1
                         Case 15, 16
                             Select Case wstaw_status
                                 Case 2
-                                    _xml = 2 ' x - anulowane,
+                                    NrObrazka = 2 ' x - anulowane,
                                     wiersz_tekst = "A - dokument unieważniony"
                                 Case Else
-                                    _xml = 0
+                                    NrObrazka = 0
                                     ' dokumenty WB 15 = FV, 16 = FS
                                     '2^0=1; 2^1=2; 2^2=4; 2^3=8; 2^4=16; 2^5=32; 2^6=64; 2^7=128
                                     'b4	4	Dokument został zrealizowany w całości - rozliczony
@@ -71,51 +71,51 @@ Partial Public Class Form1
                                         ' The order of the ElseIf tests decides the icon. Bit 4
                                         ' wins over everything else, so StatusEx = 5 (4+1) shows
                                         ' CA.
-                                        _xml = 7 ' zrealizowane w całości
+                                        NrObrazka = 7 ' zrealizowane w całości
                                         wiersz_tekst = "CA - zrealizowano całkowicie"
                                     ElseIf (wstaw_statusEx And 16) = 16 And Not (wstaw_statusEx And 1) = 1 Then 'b4
-                                        _xml = 9 ' zrealizowane fakturą końcową
+                                        NrObrazka = 9 ' zrealizowane fakturą końcową
                                         wiersz_tekst = "K - zrealizowane fakturą zaliczkową końcową"
                                     ElseIf (wstaw_statusEx And 8) = 8 And Not (wstaw_statusEx And 1) = 1 Then 'b3
-                                        _xml = 8 ' zrealizowane fakturą częściową
+                                        NrObrazka = 8 ' zrealizowane fakturą częściową
                                         wiersz_tekst = "Z - zrealizowane fakturą zaliczkową częściową"
                                     ElseIf ((wstaw_statusEx And 2) = 2) Or ((wstaw_statusEx And 3) = 3) Then 'b1
-                                        _xml = 7 ' zrealizowane w całości gdy cześciowa zrealizowana przez paragony
+                                        NrObrazka = 7 ' zrealizowane w całości gdy cześciowa zrealizowana przez paragony
                                         wiersz_tekst = "CA - zrealizowano całkowicie"
                                     ElseIf (wstaw_statusEx And 1) = 1 Then 'b1
-                                        _xml = 6 ' w części zrealizowane
+                                        NrObrazka = 6 ' w części zrealizowane
                                         wiersz_tekst = "C - zrealizowane częściowo"
                                     ElseIf wstaw_status = 8 Then ' on-line
-                                        _xml = 7 ' zrealizowane w całości gdy cześciowa zrealizowana przez paragony
+                                        NrObrazka = 7 ' zrealizowane w całości gdy cześciowa zrealizowana przez paragony
                                         wiersz_tekst = "CA - zrealizowano całkowicie"
                                     End If
                             End Select
                         Case Else
                             Select Case wstaw_status
                                 Case 0
-                                    _xml = 1 '  C - nie przesyłać do MZ 
+                                    NrObrazka = 1 '  C - nie przesyłać do MZ 
                                     wiersz_tekst = "C - nie wywołuje skutku magazynowego"
                                 Case 1
-                                    ' Status 1 leaves _xml at 0, so the cell keeps its own value
+                                    ' Status 1 leaves NrObrazka at 0, so the cell keeps its own value
                                     ' and gets an empty tooltip.
-                                    _xml = 0
+                                    NrObrazka = 0
                                 Case 2
-                                    _xml = 2 ' x - anulowane
+                                    NrObrazka = 2 ' x - anulowane
                                     wiersz_tekst = "A - dokument unieważniony"
                                 Case 3
-                                    _xml = 3 ' o - odłożony skutek magazynowy 
+                                    NrObrazka = 3 ' o - odłożony skutek magazynowy 
                                     wiersz_tekst = "O - odłożony skutek magazynowy"
                                 Case 4
                                     wiersz_tekst = "Z - wywołuje skutek magazynowy tylko na magazynie źródłowym"
-                                    _xml = 4 '  zrealizowane
+                                    NrObrazka = 4 '  zrealizowane
                             End Select
                     End Select
 
                 End If
                 ' ewentualne obrócenie obrazka statusu
-                If _xml <> 0 Then
+                If NrObrazka <> 0 Then
                     ' The icon replaces the cell value only for a nonzero slot.
-                    e.Value = dokStatusImage(_xml)
+                    e.Value = dokStatusImage(NrObrazka)
                 End If
 
                 ' tekst w podpowiedzi do zawartości pomocniczej do kolumny
@@ -130,7 +130,7 @@ Partial Public Class Form1
 
                 ' The Typ column always gets an image. Slot 0 is used when the type/subtype pair
                 ' is not listed below.
-                _xml = 0
+                NrObrazka = 0
 
                 If Not IsDBNull(wiersz.Cells("dok_Typ").Value) AndAlso Not IsDBNull(wiersz.Cells("dok_PodTyp").Value) AndAlso
                 wiersz.Cells("dok_Typ").Value > 0 AndAlso wiersz.Cells("dok_PodTyp").Value >= 0 Then
@@ -143,30 +143,30 @@ Partial Public Class Form1
                             Select Case wstaw_podtyp
                                 Case 1
                                     wiersz_tekst = "faktura detaliczna (FSd)"
-                                    _xml = 1
+                                    NrObrazka = 1
                                 Case 2
                                     wiersz_tekst = "faktura zbiorcza (FSz)"
-                                    _xml = 2
+                                    NrObrazka = 2
                                 Case 3
                                     wiersz_tekst = "faktura zaliczkowa (FSzal)"
-                                    _xml = 3
+                                    NrObrazka = 3
                                 Case 4
                                     wiersz_tekst = "faktura zaliczkowa częściowa (FSzc)"
-                                    _xml = 4
+                                    NrObrazka = 4
                                 Case 5
                                     wiersz_tekst = "faktura zaliczkowa końcowa (FSzk)"
-                                    _xml = 5
+                                    NrObrazka = 5
                             End Select
                         Case 1
                             Select Case wstaw_podtyp
                                 Case 1
                                     wiersz_tekst = "faktura RR (FZr)"
-                                    _xml = 6
+                                    NrObrazka = 6
                                 Case 2
                                     wiersz_tekst = "faktura zbiorcza (FZz)"
                                     ' Slot 2 is shared with the sales summary invoice (type 2,
                                     ' subtype 2).
-                                    _xml = 2
+                                    NrObrazka = 2
                             End Select
                         ' These types get slot 0 and no tooltip.
                         Case 3, 4, 7, 8, 9 '  zamówienia i oferty  >>> przesyłane po normalnemy
@@ -174,47 +174,47 @@ Partial Public Class Form1
                             Select Case wstaw_podtyp
                                 Case 1
                                     wiersz_tekst = "korekta faktury do nieistniejącego (KFZn)"
-                                    _xml = 8
+                                    NrObrazka = 8
                             End Select
                         Case 6
                             Select Case wstaw_podtyp
                                 Case 1
                                     wiersz_tekst = "korekta faktury do nieistniejącego (KFSn)"
-                                    _xml = 9
+                                    NrObrazka = 9
                                 Case 2
                                     wiersz_tekst = "korekta zaliczki (KFSzal)"
-                                    _xml = 10
+                                    NrObrazka = 10
                             End Select
                         Case 16  '    zamówienie odbiorcy
                             Select Case wstaw_podtyp
                                 Case 1
                                     wiersz_tekst = "zamówienie zaliczkowe (ZKzal)"
                                     ' Slot 10 is also used for type 6 subtype 2.
-                                    _xml = 10
+                                    NrObrazka = 10
                             End Select
                         Case 21
                             Select Case wstaw_podtyp
                                 Case 1
                                     wiersz_tekst = "paragon fiskalny (PAf)"
-                                    _xml = 16
+                                    NrObrazka = 16
                                 Case 2
                                     wiersz_tekst = "paragon imienny (PAi)"
-                                    _xml = 17
+                                    NrObrazka = 17
                                 Case 3
                                     wiersz_tekst = "paragon odebrany z kasy (PAk)"
-                                    _xml = 18
+                                    NrObrazka = 18
                             End Select
                         Case 10
                             Select Case wstaw_podtyp
                                 Case 1
                                     wiersz_tekst = "przyjęcie zewnętrzne automatyczne (PZa)"
-                                    _xml = 20
+                                    NrObrazka = 20
                                 Case 2
                                     wiersz_tekst = "przyjęcie zewnętrzne z VAT (PZv)"
-                                    _xml = 21
+                                    NrObrazka = 21
                                 Case 3
                                     wiersz_tekst = "przyjęcie zewnętrzne PZk"
-                                    _xml = 22
+                                    NrObrazka = 22
                             End Select
                         Case 11
                             Select Case wstaw_podtyp
@@ -222,13 +222,13 @@ Partial Public Class Form1
                                     wiersz_tekst = "wydanie zewnętrzne automatyczne (WZa)"
                                     ' Issue documents use the same slots 20–22 as receipt
                                     ' documents of type 10.
-                                    _xml = 20
+                                    NrObrazka = 20
                                 Case 2
                                     wiersz_tekst = "wydanie zewnętrzne z VAT (WZv)"
-                                    _xml = 21
+                                    NrObrazka = 21
                                 Case 3
                                     wiersz_tekst = "wydanie zewnętrzne WZk"
-                                    _xml = 22
+                                    NrObrazka = 22
                             End Select
                     End Select
 
@@ -236,7 +236,7 @@ Partial Public Class Form1
                 End If
                 
                 ' obrócenie obrazka typu
-                e.Value = dokTypImage(_xml)
+                e.Value = dokTypImage(NrObrazka)
 
                 ' tekst w podpowiedzi do zawartości pomocniczej do kolumny
                 dgv_dok.Rows(e.RowIndex).Cells(e.ColumnIndex).ToolTipText = wiersz_tekst
@@ -246,7 +246,7 @@ Partial Public Class Form1
 
     End Sub
 
-    Private Sub fm_WyborPozycjiDodanie_Close(sender As Object, e As EventArgs) Handles Me.Closed
+    Private Sub Form1_Closed(sender As Object, e As EventArgs) Handles Me.Closed
         Dim intWybranyOkres As Integer
 
         ' wstaw do rejestru  ostatnie opcje
@@ -257,9 +257,9 @@ Partial Public Class Form1
             intWybranyOkres = CmbM_Okres.WybranyRodzajOkresu
         End If
 
-        ' Periods 8, 9 and 10 are saved as 7, so the next session starts with period 7.
-        If intWybranyOkres = 10 Or intWybranyOkres = 9 Or intWybranyOkres = 8 Then
-            intWybranyOkres = 7
+        ' Periods whose dates the user picks are saved as the current month.
+        If intWybranyOkres = enumWyborDatyOkresy.Zakres Or intWybranyOkres = enumWyborDatyOkresy.Miesiac Or intWybranyOkres = enumWyborDatyOkresy.Dzien Then
+            intWybranyOkres = enumWyborDatyOkresy.BiezacyMiesiac
         End If
         
         SetRegData(LRegNameOkres, intWybranyOkres)

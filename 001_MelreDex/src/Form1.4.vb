@@ -5,7 +5,7 @@ Partial Public Class Form1
 
 
     Private Sub UstawDGV()
-        Dim IloscDokSQL As String = ""
+        Dim WarunekSQL As String = ""
         Dim ZaznaczonyNr As Integer = -1
         Dim TypDokSQL As String = ""
         Dim CzyZmianaWyboruTyp As Boolean = False
@@ -18,7 +18,7 @@ Partial Public Class Form1
 
         ' Read before the flag combo is cleared, so the earlier choice can be handed to
         ' ZaladujFlagi when the options are rebuilt.
-        Dim idp As Integer = cmbM_Flaga.WybraneId
+        Dim PoprzedniaFlagaId As Integer = cmbM_Flaga.WybraneId
 
         ' The order of IDs does not matter. A different count, or a newly selected type missing
         ' from the previous set, counts as a change. For example, {2,1} after {1,2} is no change,
@@ -50,29 +50,29 @@ Partial Public Class Form1
             If opc_TypDok.IsDowolneChecked Then TabelaID = opc_TypDok.WszystkieID Else TabelaID = opc_TypDok.ZaznaczoneID
             For Each ID_Typ In TabelaID
                 istnieje = False
-                Dim TypDok As StrDokTyp
-                For Each TypDok In LsDokTypWybr
+                Dim WybranyTyp As StrDokTyp
+                For Each WybranyTyp In LsDokTypWybr
                     ' A type matches on either DokTyp or DokTypCombo.
-                    If TypDok.DokTyp = ID_Typ Or TypDok.DokTypCombo = ID_Typ Then
+                    If WybranyTyp.DokTyp = ID_Typ Or WybranyTyp.DokTypCombo = ID_Typ Then
                         istnieje = True
                         Exit For
                     End If
                 Next
 
-                ' After Exit For, TypDok still holds the matching entry. Its IdFlagi is added only
+                ' After Exit For, WybranyTyp still holds the matching entry. Its IdFlagi is added only
                 ' once, so LsIdFlagiOpcje has no duplicates.
                 If istnieje Then
                     istnieje = False
                     For Each id As Integer In LsIdFlagiOpcje
-                        If id = TypDok.IdFlagi Then
+                        If id = WybranyTyp.IdFlagi Then
                             istnieje = True
                             Exit For
                         End If
                     Next
-                    If istnieje = False Then LsIdFlagiOpcje.Add(TypDok.IdFlagi)
+                    If istnieje = False Then LsIdFlagiOpcje.Add(WybranyTyp.IdFlagi)
                 End If
             Next
-            ZaladujFlagi(LsIdFlagiOpcje, idp, True)
+            ZaladujFlagi(LsIdFlagiOpcje, PoprzedniaFlagaId, True)
         End If
         ' Kept for the change test on the next refresh.
         DokTypZaznacz = opc_TypDok.ZaznaczoneID
@@ -83,24 +83,24 @@ Partial Public Class Form1
             TypDokSQL = opc_TypDok.ZaznaczoneIdSQLStr
         End If
 
-        ' IloscDokSQL starts with WHERE and sits between sqlDok and sqlDokOrder, so sqlDok must
+        ' WarunekSQL starts with WHERE and sits between sqlDok and sqlDokOrder, so sqlDok must
         ' not contain a WHERE of its own. BETWEEN includes both DataOd and DataDo.
-        IloscDokSQL = "WHERE D.dok_DataWyst BETWEEN " & dt2str(CmbM_Okres.DataOd, Daty2StrEnum.Dt2StrSQLCast) _
+        WarunekSQL = "WHERE D.dok_DataWyst BETWEEN " & dt2str(CmbM_Okres.DataOd, Daty2StrEnum.Dt2StrSQLCast) _
                     & " AND " & dt2str(CmbM_Okres.DataDo, Daty2StrEnum.Dt2StrSQLCast)
-        IloscDokSQL += " AND dbo.fnMAKE_DOKPARAM(D.dok_Typ, D.dok_Podtyp) IN (" & TypDokSQL & ")"
+        WarunekSQL += " AND dbo.fnMAKE_DOKPARAM(D.dok_Typ, D.dok_Podtyp) IN (" & TypDokSQL & ")"
 
-        If CmbM_Mag.MagazynDowolny = False Then IloscDokSQL += " AND ISNULL (D.dok_MagId,0)=" & CmbM_Mag.MagazynId.ToString
+        If CmbM_Mag.MagazynDowolny = False Then WarunekSQL += " AND ISNULL (D.dok_MagId,0)=" & CmbM_Mag.MagazynId.ToString
         If cmbM_Flaga.WybranaOpcjaDowolny = False Then
-            IloscDokSQL += " AND ISNULL (flg_Numer,0)="
+            WarunekSQL += " AND ISNULL (flg_Numer,0)="
             ' Brak maps to 0, the ISNULL default, so it selects documents with no flag.
             If cmbM_Flaga.WybranaOpcjaBrak Then
-                IloscDokSQL += "0"
+                WarunekSQL += "0"
             Else
                 ' Compares flag numbers, not ids: the chosen flg_id is translated to its flg_Numer
                 ' through DtFlagi.
                 For Each rowFlagi As DataRow In DtFlagi.Rows
                     If rowFlagi.Item("flg_id") = cmbM_Flaga.WybraneId Then
-                        IloscDokSQL += rowFlagi.Item("flg_Numer").ToString
+                        WarunekSQL += rowFlagi.Item("flg_Numer").ToString
                         Exit For
                     End If
                 Next
@@ -108,28 +108,28 @@ Partial Public Class Form1
         End If
         If cmbM_Kat.WybranaOpcjaDowolny = False Then
             ' Same rule as the flag: Brak becomes 0 and matches a NULL category.
-            IloscDokSQL += " AND ISNULL (D.dok_KatId,0)=" & If(cmbM_Kat.WybranaOpcjaBrak, 0, cmbM_Kat.WybraneId).ToString
+            WarunekSQL += " AND ISNULL (D.dok_KatId,0)=" & If(cmbM_Kat.WybranaOpcjaBrak, 0, cmbM_Kat.WybraneId).ToString
         End If
 
         If cmbM_Eksport.WybranaOpcjaDowolny = False Then
             ' WybraneId 1 keeps documents present in the log and any other id keeps those absent.
             ' Only log rows with dml_PrgId=47 and dml_Status=1 count.
-            IloscDokSQL += " AND D.dok_ID " & If(cmbM_Eksport.WybraneId = 1, "", "NOT") & " IN (SELECT dml_DokId" &
+            WarunekSQL += " AND D.dok_ID " & If(cmbM_Eksport.WybraneId = 1, "", "NOT") & " IN (SELECT dml_DokId" &
                                 " FROM dbo.ralsaza_LogWysylki WHERE dml_PrgId=47 AND dml_Status=1) " & NewLine(1)
         End If
         If cmbM_CechaKh.WybranaOpcjaDowolny = False Then
             ' A NULL payer becomes -1, so it still takes part in the IN / NOT IN test.
-            IloscDokSQL += " AND ISNULL (D.dok_PlatnikId,-1) "
+            WarunekSQL += " AND ISNULL (D.dok_PlatnikId,-1) "
             If cmbM_CechaKh.WybranaOpcjaBrak Then
-                IloscDokSQL &= " NOT IN (SELECT ck_idKhnt FROM dbo.kh_CechaKh) " & NewLine(1)
+                WarunekSQL &= " NOT IN (SELECT ck_idKhnt FROM dbo.kh_CechaKh) " & NewLine(1)
             Else
-                IloscDokSQL &= " IN (SELECT ck_idKhnt FROM dbo.kh_CechaKh WHERE ck_IdCecha=" & cmbM_CechaKh.WybraneId.ToString & ") " & NewLine(1)
+                WarunekSQL &= " IN (SELECT ck_idKhnt FROM dbo.kh_CechaKh WHERE ck_IdCecha=" & cmbM_CechaKh.WybraneId.ToString & ") " & NewLine(1)
             End If
         End If
         If cmbM_GrupaKh.WybranaOpcjaDowolny = False Then
             ' Refers to the KH alias, and the flag filter uses an unqualified flg_Numer, so sqlDok
             ' must supply both.
-            IloscDokSQL &= " AND ISNULL (KH.kh_IdGrupa,0)=" & cmbM_GrupaKh.WybraneId.ToString & " " & NewLine(1)
+            WarunekSQL &= " AND ISNULL (KH.kh_IdGrupa,0)=" & cmbM_GrupaKh.WybraneId.ToString & " " & NewLine(1)
         End If
 
         PrgInit = False
@@ -159,7 +159,7 @@ Partial Public Class Form1
         ' Lets the wait cursor and the emptied grid show before the query blocks the UI thread.
         Application.DoEvents()
 
-        If sql_Select(Myconn.SqlConn, True, DtDok, sqlDok & Environment.NewLine & IloscDokSQL & Environment.NewLine & sqlDokOrder, "Błąd przygotowania tabeli dokumentów", Nothing, 1500, Nothing) Then
+        If sql_Select(Myconn.SqlConn, True, DtDok, sqlDok & Environment.NewLine & WarunekSQL & Environment.NewLine & sqlDokOrder, "Błąd przygotowania tabeli dokumentów", Nothing, 1500, Nothing) Then
             dgv_dok.DataSource = DtDok
             lb_IloscDok.Text = "Ilość dokumentów: " & DtDok.Rows.Count.ToString("### ### ### ### ##0")
 

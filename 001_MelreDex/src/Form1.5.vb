@@ -5,18 +5,15 @@ Partial Public Class Form1
     ''' Uruchomienie inicjalizacji programu
     ''' </summary>
     Public Function InitForm() As Boolean
-        ' Problem carries success, not failure: True means every step so far worked, and each
-        ' later step runs only while it stays True. The final value is returned and also stored in
-        ' PrgInit.
-        Dim Problem As Boolean = True
-        Dim DokTypie As New DataTable
+        Dim OK As Boolean = True
+        Dim DtLogWysylki As New DataTable
         Dim ListaTypDok As New List(Of Wybor_Opcji.StrDaneOpcjiPozycje)
-        Dim IdFrom As Integer
+        Dim ZapisanyOkres As Integer
         Dim IdTutaj As Boolean
-        Dim ListDokTypSelID As New List(Of Integer)
+        Dim LsIdGrupFlag As New List(Of Integer)
 
         'Ustalenie parametrów setpości
-        Problem = sql_Select(Myconn.SqlConn, True, DTBanki, "SELECT rb_id, ISNULL (rb_nazwa,'') as nazwa, ISNULL (rb_numer,'') as numer, ISNULL (rb_bank,'') as bank, ISNULL (rb_nazwa,'') + ' ('+ISNULL (rb_numer,'')+')' as opis, rb_Podstawowy FROM dbo.rb__RachBankowy WHERE rb_Status='N' AND rb_TypObiektu=0", "Bład odczytu danych banków", Nothing, 1500, Nothing)
+        OK = sql_Select(Myconn.SqlConn, True, DTBanki, "SELECT rb_id, ISNULL (rb_nazwa,'') as nazwa, ISNULL (rb_numer,'') as numer, ISNULL (rb_bank,'') as bank, ISNULL (rb_nazwa,'') + ' ('+ISNULL (rb_numer,'')+')' as opis, rb_Podstawowy FROM dbo.rb__RachBankowy WHERE rb_Status='N' AND rb_TypObiektu=0", "Bład odczytu danych banków", Nothing, 1500, Nothing)
         konf = New Konfiguracja_RALSAZA(Myconn.SqlConn, 0, ProgramNumer, Nothing)
         If konf.DefaultData = True Then
             konf.VBool1 = True
@@ -59,7 +56,7 @@ Partial Public Class Form1
             konf.VMoney1 = 1 'Wersja raportu: Bit-0 : 0-Config , 1-Własny 
             konf.VMoney2 = 100001 'Standardowa wersja programu (do wykrywania zmiany)
             konf.VMoney3 = -1 'Wybór wg cechy domyślny na ING Faktoring (-1)
-            konf.VMoney4 = 161
+            konf.VMoney4 = Reg_Proj_Wersja_Int
 
             konf.WriteConfig(Nothing, Nothing)
         End If
@@ -74,14 +71,14 @@ Partial Public Class Form1
             konf.WriteConfig(Nothing, Nothing)
         End If
         If konf.VMoney4 < 0 Then
-            konf.VMoney4 = 161
+            konf.VMoney4 = Reg_Proj_Wersja_Int
             konf.WriteConfig(Nothing, Nothing)
         End If
 
         'Ustalenie wersji konfiguracji bazy danych (Nie pozwol2 na  uruchamianie nowszego programu 2.1.4 i uruchamianiu na nim stanowiska 2.1.3 
-        If konf.VMoney4 < 161 Then
-            If MsgBox("Uwaga !!!" & Environment.NewLine & "Uruchomiono nowszą wersję programu. Wymagana jest aktualizacja programu na wszystkich stanowiskach. Czy kontynuować ?", CType(MsgBoxStyle.Question Or MsgBoxStyle.YesNo Or MsgBoxStyle.DefaultButton2, MsgBoxStyle), "Pytanie aktualizacja programu") = MsgBoxResult.Yes Then
-                konf.VMoney4 = 161
+        If konf.VMoney4 < Reg_Proj_Wersja_Int Then
+            If MsgBox("Uwaga !!!" & Environment.NewLine & "Uruchomiono nowszą wersję programu. Wymagana jest aktualizacja programu na wszystkich stanowiskach. Czy kontynuować ?", MsgBoxStyle.Question Or MsgBoxStyle.YesNo Or MsgBoxStyle.DefaultButton2, "Pytanie aktualizacja programu") = MsgBoxResult.Yes Then
+                konf.VMoney4 = Reg_Proj_Wersja_Int
                 konf.WriteConfig(Nothing, Nothing)
             Else
                 ' End ends the process at once without the normal form shutdown, so the connection
@@ -92,14 +89,14 @@ Partial Public Class Form1
             End If
         End If
         'Ustalenie wersji konfiguracji bazy danych czy nie jest nowzsa niż ten program (jeśli inny program jest nowszy niż ten to rezygnacja z uruchomienia)
-        If konf.VMoney4 > 161 Then
+        If konf.VMoney4 > Reg_Proj_Wersja_Int Then
             Dim AutoKontynuacjaDoAKtalizacji = False
             ' Automatic update is offered only when the downloadable version is at least the
             ' stored marker. Otherwise the download page is opened instead.
             If NowaWersja.UpdateInfoVersion() AndAlso CDec(NowaWersja.NewProgramVersion) >= konf.VMoney4 Then
                 AutoKontynuacjaDoAKtalizacji = True
             End If
-            If MsgBox("Uwaga !!!" & Environment.NewLine & "Uruchomiono starszą wersję programu, niż ostatnio uruchamiana na innych stanowiskach (wersja: " & konf.VMoney4.ToString("##0") & ")." & NewLine(1) & "Proszę dokonać aktualizacji programu. " & NewLine(1) & If(AutoKontynuacjaDoAKtalizacji, "Czy dokonać automatycznej aktualizacji ?", "Czy otworzyć stronę WWW do pobrania najnowsze wersji programu ?"), CType(MsgBoxStyle.Question Or MsgBoxStyle.YesNo Or MsgBoxStyle.DefaultButton2, MsgBoxStyle), "Pytanie aktualizacja programu") = MsgBoxResult.Yes Then
+            If MsgBox("Uwaga !!!" & Environment.NewLine & "Uruchomiono starszą wersję programu, niż ostatnio uruchamiana na innych stanowiskach (wersja: " & konf.VMoney4.ToString("##0") & ")." & NewLine(1) & "Proszę dokonać aktualizacji programu. " & NewLine(1) & If(AutoKontynuacjaDoAKtalizacji, "Czy dokonać automatycznej aktualizacji ?", "Czy otworzyć stronę WWW do pobrania najnowsze wersji programu ?"), MsgBoxStyle.Question Or MsgBoxStyle.YesNo Or MsgBoxStyle.DefaultButton2, "Pytanie aktualizacja programu") = MsgBoxResult.Yes Then
                 If AutoKontynuacjaDoAKtalizacji Then
                     If NowaWersja.DownloadUpdateFiles("", "", pg1) Then
                         If Not NowaWersja.UpdateMainProgram("") Then
@@ -195,94 +192,94 @@ Partial Public Class Form1
             TypDokDodaj(393217)
         End If
 
-        If Problem Then Problem = cmbM_RodzjaEksp.Init(lk_RodzajEksportu, False, "(dowolny)", False, "(brak)", False)
-        If Problem Then
+        If OK Then OK = cmbM_RodzjaEksp.Init(lk_RodzajEksportu, False, "(dowolny)", False, "(brak)", False)
+        If OK Then
             For Each poz In RodzajEksportow
                 cmbM_RodzjaEksp.Dodaj(poz.NazwaPola, poz.IDPola, False, Nothing, "")
             Next
         End If
 
         'ustalnie obrazu flag i statusów dokumentu 
-        If Problem Then Problem = LoadImagesFlagaStatus()
+        If OK Then OK = LoadImagesFlagaStatus()
 
         'Ustalenie rodzajów typów dokumntów i grup filtrów
-        If Problem Then LsDokTypWybr = LoadDokHTypWybr(TypDok)
+        If OK Then LsDokTypWybr = LoadDokHTypWybr(TypDok)
 
         'dadanie ich do opcji 
-        If Problem Then
+        If OK Then
             For Each poz In LsDokTypWybr
                 ListaTypDok.Add(Wybor_Opcji.PozycjaOpcji(poz.DokTypCombo, poz.Mnemonik + " - " + poz.Opis, poz.Mnemonik))
                 'Ustalenie jakie id typu wchodzi naraz
                 IdTutaj = False
                 ' This collects the distinct flag-group ids of the selected document types, so
                 ' ZaladujFlagi receives each group only once.
-                For Each Id In ListDokTypSelID
+                For Each Id In LsIdGrupFlag
                     If Id = poz.IdFlagi Then
                         IdTutaj = True : Exit For
                     End If
                 Next
-                If Not IdTutaj Then ListDokTypSelID.Add(poz.IdFlagi)
+                If Not IdTutaj Then LsIdGrupFlag.Add(poz.IdFlagi)
             Next
         End If
 
         'inicjalizacja stanu okesu z ostatniego uruchomienia 
-        IdFrom = GetRegDataI(LRegNameOkres)
+        ZapisanyOkres = GetRegDataI(LRegNameOkres)
         ' A stored -1 is kept and shows an undetermined period below. Only values below -1 fall
         ' back to the 30-day default.
-        If IdFrom < -1 Then IdFrom = enumWyborDatyOkresy.Ostatnie30Dni 'dla nowych instalacji 
+        If ZapisanyOkres < -1 Then ZapisanyOkres = enumWyborDatyOkresy.Ostatnie30Dni 'dla nowych instalacji 
 
-        If Problem Then Problem = CmbM_Okres.Init(lk_Okres, enumWyborDatyOkresy.Ostatnie30Dni)
-        If Problem Then CmbM_Okres.DodajUruchomienieProceduryPoZmianieDaty(AddressOf lk_Odswiez_LinkClicked)
+        If OK Then OK = CmbM_Okres.Init(lk_Okres, enumWyborDatyOkresy.Ostatnie30Dni)
+        If OK Then CmbM_Okres.DodajUruchomienieProceduryPoZmianieDaty(AddressOf lk_Odswiez_LinkClicked)
 
-        If Problem Then Problem = CmbM_Mag.Init(lk_Magazyn, Myconn.SqlConn, -1, True)
-        If Problem Then CmbM_Mag.DodajUruchomienieProceduryPoZmianieMagazynu(AddressOf lk_Odswiez_LinkClicked)
+        If OK Then OK = CmbM_Mag.Init(lk_Magazyn, Myconn.SqlConn, -1, True)
+        If OK Then CmbM_Mag.DodajUruchomienieProceduryPoZmianieMagazynu(AddressOf lk_Odswiez_LinkClicked)
 
         'inicjalizacja typu dokumentu 
-        If Problem Then Problem = opc_TypDok.Init(lk_Dokument, "Wybierz Dokumenty", ListaTypDok, True, "dowolny", False, Nothing, False)
-        If Problem Then Problem = opc_TypDok.ZaznaczID(-1, True)
-        ' This runs even when Problem is False, so DokTypZaznacz always starts as the single "any"
-        ' entry (-1) that matches ZaznaczID(-1).
-        ReDim DokTypZaznacz(0) : DokTypZaznacz(0) = -1
-        If Problem Then opc_TypDok.DodajUruchomienieProceduryPoKliknieciu(AddressOf lk_Odswiez_LinkClicked)
-        If Problem Then
-            If IdFrom < 0 Then
+        If OK Then OK = opc_TypDok.Init(lk_Dokument, "Wybierz Dokumenty", ListaTypDok, True, "dowolny", False, Nothing, False)
+        If OK Then OK = opc_TypDok.ZaznaczID(Wybor_Opcji.IdDowolny, True)
+        ' This runs even when OK is False, so DokTypZaznacz always starts as the single "any"
+        ' entry that ZaznaczID selects.
+        ReDim DokTypZaznacz(0) : DokTypZaznacz(0) = Wybor_Opcji.IdDowolny
+        If OK Then opc_TypDok.DodajUruchomienieProceduryPoKliknieciu(AddressOf lk_Odswiez_LinkClicked)
+        If OK Then
+            If ZapisanyOkres < 0 Then
                 CmbM_Okres.ZmienOkresWyswietlany(enumWyborDatyOkresy.Nieokreslony, DateTime.MinValue, DateTime.MinValue, True)
             Else
-                CmbM_Okres.ZmienOkresWyswietlany(IdFrom, DateTime.MinValue, DateTime.MinValue, True)
+                CmbM_Okres.ZmienOkresWyswietlany(ZapisanyOkres, DateTime.MinValue, DateTime.MinValue, True)
             End If
         End If
 
-        If Problem Then Problem = ZaladujFlagi(ListDokTypSelID, -100, False)
+        If OK Then OK = ZaladujFlagi(LsIdGrupFlag, -100, False)
 
         'Kategorie kontrahentów 
-        If Problem Then Problem = sql_Select(Myconn.SqlConn, True, DtKat, "SELECT kat_id, kat_Nazwa FROM dbo.sl_Kategoria WHERE kat_Typ=2 ORDER BY kat_Nazwa", "Błąd odczytu Kategorii", Nothing, 1500, Nothing)
-        If Problem Then Problem = cmbM_Kat.Init(lk_Kategoria, True, "(dowolna)", True, "(brak)", False)
-        If Problem Then Problem = cmbM_Kat.Dodaj(DtKat, "kat_id", "kat_Nazwa", -2, "")
-        If Problem Then Problem = cmbM_Kat.WybierzDowolny()
-        If Problem Then cmbM_Kat.DodajUruchomienieProceduryPoZmianieWyboru(AddressOf lk_Odswiez_LinkClicked)
+        If OK Then OK = sql_Select(Myconn.SqlConn, True, DtKat, "SELECT kat_id, kat_Nazwa FROM dbo.sl_Kategoria WHERE kat_Typ=2 ORDER BY kat_Nazwa", "Błąd odczytu Kategorii", Nothing, 1500, Nothing)
+        If OK Then OK = cmbM_Kat.Init(lk_Kategoria, True, "(dowolna)", True, "(brak)", False)
+        If OK Then OK = cmbM_Kat.Dodaj(DtKat, "kat_id", "kat_Nazwa", -2, "")
+        If OK Then OK = cmbM_Kat.WybierzDowolny()
+        If OK Then cmbM_Kat.DodajUruchomienieProceduryPoZmianieWyboru(AddressOf lk_Odswiez_LinkClicked)
 
         'Status eksportu Dokumentów 
-        If Problem Then Problem = cmbM_Eksport.Init(lk_StatusEksportu, True, "(dowolny)", False, "(brak)", False)
-        If Problem Then Problem = cmbM_Eksport.Dodaj("Wyeksportowany", 1, False, Nothing, "")
-        If Problem Then Problem = cmbM_Eksport.Dodaj("Niewyeksportowany", 2, False, Nothing, "")
-        If Problem Then Problem = cmbM_Eksport.WybierzOpcjeID(2)
+        If OK Then OK = cmbM_Eksport.Init(lk_StatusEksportu, True, "(dowolny)", False, "(brak)", False)
+        If OK Then OK = cmbM_Eksport.Dodaj("Wyeksportowany", 1, False, Nothing, "")
+        If OK Then OK = cmbM_Eksport.Dodaj("Niewyeksportowany", 2, False, Nothing, "")
+        If OK Then OK = cmbM_Eksport.WybierzOpcjeID(2)
 
         'grupy kontrahentów 
-        If Problem Then Problem = cmbM_GrupaKh.Init(lk_GrupaKh, True, "(dowolna)", True, "(brak)", False)
-        If Problem Then Problem = cmbM_GrupaKh.Dodaj(Myconn.SqlConn, "SELECT grk_id, grk_Nazwa FROM dbo.sl_GrupaKh ORDER BY grk_nazwa", "grk_id", "grk_nazwa", -1, Nothing, "")
-        If Problem Then Problem = cmbM_GrupaKh.WybierzDowolny()
+        If OK Then OK = cmbM_GrupaKh.Init(lk_GrupaKh, True, "(dowolna)", True, "(brak)", False)
+        If OK Then OK = cmbM_GrupaKh.Dodaj(Myconn.SqlConn, "SELECT grk_id, grk_Nazwa FROM dbo.sl_GrupaKh ORDER BY grk_nazwa", "grk_id", "grk_nazwa", -1, Nothing, "")
+        If OK Then OK = cmbM_GrupaKh.WybierzDowolny()
 
         'Cechy kontrahentów 
-        If Problem Then Problem = sql_Select(Myconn.SqlConn, True, DTCecha, "SELECT ckh_id, ckh_Nazwa FROM dbo.sl_CechaKh ORDER BY ckh_nazwa", "Błąd odczytu cech kontrahentów", Nothing, 1500, Nothing)
-        If Problem Then Problem = cmbM_CechaKh.Init(lk_CechaKh, True, "(dowolna)", True, "(brak)", False)
+        If OK Then OK = sql_Select(Myconn.SqlConn, True, DTCecha, "SELECT ckh_id, ckh_Nazwa FROM dbo.sl_CechaKh ORDER BY ckh_nazwa", "Błąd odczytu cech kontrahentów", Nothing, 1500, Nothing)
+        If OK Then OK = cmbM_CechaKh.Init(lk_CechaKh, True, "(dowolna)", True, "(brak)", False)
         ' The default preselection from VMoney3 applies only when the bit-16 export is both
         ' licensed and enabled. Otherwise -1 is passed.
-        If Problem Then Problem = cmbM_CechaKh.Dodaj(DTCecha, "ckh_id", "ckh_nazwa", CInt(If(((Liczba_Stanowisk And 16) = 16) AndAlso ((konf.VInt9 And 16) = 16), konf.VMoney3, -1)), "")
+        If OK Then OK = cmbM_CechaKh.Dodaj(DTCecha, "ckh_id", "ckh_nazwa", CInt(If(((Liczba_Stanowisk And 16) = 16) AndAlso ((konf.VInt9 And 16) = 16), konf.VMoney3, -1)), "")
 
-        If Problem Then cmbM_Eksport.DodajUruchomienieProceduryPoZmianieWyboru(AddressOf lk_Odswiez_LinkClicked)
-        If Problem Then cmbM_CechaKh.DodajUruchomienieProceduryPoZmianieWyboru(AddressOf lk_Odswiez_LinkClicked)
-        If Problem Then cmbM_GrupaKh.DodajUruchomienieProceduryPoZmianieWyboru(AddressOf lk_Odswiez_LinkClicked)
-        If Problem = False Then blad("Bład inicjalizacji komponentów filtrów. Uruchom opcję ponownie", Nothing, Nothing, Nothing)
+        If OK Then cmbM_Eksport.DodajUruchomienieProceduryPoZmianieWyboru(AddressOf lk_Odswiez_LinkClicked)
+        If OK Then cmbM_CechaKh.DodajUruchomienieProceduryPoZmianieWyboru(AddressOf lk_Odswiez_LinkClicked)
+        If OK Then cmbM_GrupaKh.DodajUruchomienieProceduryPoZmianieWyboru(AddressOf lk_Odswiez_LinkClicked)
+        If OK = False Then blad("Bład inicjalizacji komponentów filtrów. Uruchom opcję ponownie", Nothing, Nothing, Nothing)
 
 
         'Uzupełnienie głownego zapytania o preffix z przedrostkami tabel na typy dokumentów
@@ -298,13 +295,13 @@ Partial Public Class Form1
         sqlDok += "FROM dbo.dok__Dokument D LEFT JOIN dbo.adr_Historia A ON (D.dok_PlatnikAdreshId=A.adrh_id AND D.dok_Typ<>9) LEFT JOIN dbo.kh__Kontrahent KH ON KH.kh_id=D.dok_PlatnikId " & Environment.NewLine
         ' sqlIdGrupyFlag is pasted into the IN list as text, so it must already hold a
         ' comma-separated list of ids when this runs.
-        sqlDok += "LEFT JOIN fl_Wartosc FW ON (D.dok_Id=FW.flw_IdObiektu AND FW.flw_IdGrupyFlag IN (" & sqlIdGrupyFlag.ToString & ")) LEFT JOIN fl__Flagi F ON FW.flw_IdFlagi=F.flg_Id " & Environment.NewLine
+        sqlDok += "LEFT JOIN fl_Wartosc FW ON (D.dok_Id=FW.flw_IdObiektu AND FW.flw_IdGrupyFlag IN (" & sqlIdGrupyFlag & ")) LEFT JOIN fl__Flagi F ON FW.flw_IdFlagi=F.flg_Id " & Environment.NewLine
         sqlDok += "LEFT JOIN dbo.sl_Magazyn MM ON (MM.mag_Id=D.dok_OdbiorcaId AND D.dok_Typ=9) " & Environment.NewLine
         sqlDok += "LEFT JOIN dbo.sl_Kategoria K ON K.kat_Id=D.dok_KatId  " & Environment.NewLine
         sqlDokOrder = "ORDER BY D.dok_DataWyst DESC,D.dok_MagId,D.dok_Typ,D.dok_Nr DESC"
 
         'Ustalenie dostépnych magazynów i odczyt danych podmiotu istotnych na wydrach 
-        If Problem Then Problem = sql_Select(Myconn.SqlConn, True, DtMagazyn, "SELECT mag_id, mag_Symbol+' - '+mag_nazwa as mag_nz, mag_Glowny FROM dbo.sl_Magazyn WHERE mag_status=1 ORDER BY mag_symbol", "Błąd odczytu danych magazynów", Nothing, 1500, Nothing)
+        If OK Then OK = sql_Select(Myconn.SqlConn, True, DtMagazyn, "SELECT mag_id, mag_Symbol+' - '+mag_nazwa as mag_nz, mag_Glowny FROM dbo.sl_Magazyn WHERE mag_status=1 ORDER BY mag_symbol", "Błąd odczytu danych magazynów", Nothing, 1500, Nothing)
 
         'ustalenie katalogu eksportu danych
         tx_katalog.Text = ""
@@ -321,21 +318,21 @@ Partial Public Class Form1
         tx_katalog.Text = reading_folder
 
         'Odczyt danych podmiotu sprzedawcy 
-        If Problem Then Problem = sql_Select(Myconn.SqlConn, True, DtPodmiot, "SELECT adr_Nazwa, adr_NazwaPelna, adr_NIP, adr_Adres, adr_Kod, adr_Miejscowosc, adr_telefon, pa_Nazwa as Panstwo, pd_Email as Email, pd_Regon as Regon, pd_NIPUE FROM dbo.adr__Ewid LEFT JOIN dbo.sl_Panstwo ON adr_IdPanstwo=pa_id LEFT JOIN dbo.pd__podmiot ON pd_id=1 WHERE adr_typAdresu=8", "Błąd odczytu danych podmiotu", Nothing, 1500, Nothing)
-        ' Exactly one seller address row is required. Zero or several rows set Problem to False,
+        If OK Then OK = sql_Select(Myconn.SqlConn, True, DtPodmiot, "SELECT adr_Nazwa, adr_NazwaPelna, adr_NIP, adr_Adres, adr_Kod, adr_Miejscowosc, adr_telefon, pa_Nazwa as Panstwo, pd_Email as Email, pd_Regon as Regon, pd_NIPUE FROM dbo.adr__Ewid LEFT JOIN dbo.sl_Panstwo ON adr_IdPanstwo=pa_id LEFT JOIN dbo.pd__podmiot ON pd_id=1 WHERE adr_typAdresu=8", "Błąd odczytu danych podmiotu", Nothing, 1500, Nothing)
+        ' Exactly one seller address row is required. Zero or several rows set OK to False,
         ' which skips the remaining steps.
-        If Problem AndAlso DtPodmiot.Rows.Count = 1 Then
+        If OK AndAlso DtPodmiot.Rows.Count = 1 Then
             ' Line breaks become spaces and then one pass collapses double spaces. "A\r\nB"
             ' becomes "A  B" and then "A B", but four spaces only shrink to two.
             dane_firmy = DtPodmiot.Rows(0).Item("adr_NazwaPelna").ToString.Trim.Replace(vbLf, " ").Replace(vbCr, " ").Replace("  ", " ")
             Me.Text = "Eksport Dokumentów Sprzedaży dla Subiekta GT - " & Myconn.GTNazwaPodmiotu
         Else
-            Problem = False
+            OK = False
         End If
 
 
         'Wczytanie pól włąsnych zwiążanych z eksportem plików XML EDI
-        If Problem Then
+        If OK Then
             LsPolaKEdiXML = ListaPolPolWlasnych(Myconn.SqlConn, PolaWlasneTypEnum.StandardoweKontrahenci, PolaWlasneTypEnum.Tekst, -12, "Nie używaj GLN/ILN. Użyj NIPu", Nothing)
             LSPolaKInterMarche = ListaPolPolWlasnych(Myconn.SqlConn, PolaWlasneTypEnum.StandardoweKontrahenci, PolaWlasneTypEnum.Tekst, -12, "", Nothing)
             LsPolaTKamsoftBLOZ = ListaPolPolWlasnych(Myconn.SqlConn, PolaWlasneTypEnum.StandardoweTowary, PolaWlasneTypEnum.Tekst, -14, "Brak obsługi kodu BLOZ-7", Nothing)
@@ -356,7 +353,7 @@ Partial Public Class Form1
         End If
 
         'ustalenie rozdzju eksportu na podstawie poprzedniego uruchomienia
-        If Problem Then
+        If OK Then
             ' VInt4 below 1 means no export kind was chosen yet, so the first permitted kind is
             ' used. When no kind is permitted, VInt4 is left unchanged.
             If konf.VInt4 < 1 AndAlso RodzajEksportow.Count > 0 Then
@@ -372,11 +369,11 @@ Partial Public Class Form1
             End If
         End If
 
-        If Problem Then
+        If OK Then
             ' Any failure of this SELECT, not only a missing table, leads to the CREATE below. The
             ' table holds one row per program, export kind and document, and its index follows
             ' that column order.
-            If sql_Select(Myconn.SqlConn, True, DokTypie, "SELECT * FROM dbo.ralsaza_LogWysylki", Nothing, Nothing, 1500, Nothing) = False Then
+            If sql_Select(Myconn.SqlConn, True, DtLogWysylki, "SELECT * FROM dbo.ralsaza_LogWysylki", Nothing, Nothing, 1500, Nothing) = False Then
                 Dim sSQL As String = "if exists (select * from sysobjects where id = object_id('[dbo].[ralsaza_LogWysylki]') and xtype = 'U') " & vbCrLf
                 sSQL &= "  drop table [dbo].[ralsaza_LogWysylki]"
                 sSQL = "CREATE TABLE [dbo].[ralsaza_LogWysylki] (" & NewLine(1)
@@ -398,12 +395,12 @@ Partial Public Class Form1
         End If
 
         'Ustalenie że zmianny w opcjach nie są inicjalizacyjne aby zapamiętywac nowe ustawienia
-        PrgInit = Problem
+        PrgInit = OK
 
         ' The cursor is restored whether or not initialization succeeded.
         Me.Cursor = System.Windows.Forms.Cursors.Default
         System.Windows.Forms.Application.DoEvents()
-        Return Problem
+        Return OK
     End Function
 
 End Class

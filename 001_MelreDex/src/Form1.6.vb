@@ -23,7 +23,7 @@ Partial Public Class Form1
             sqlIdGrupyFlag &= ", " & s.ToString
         Next
 
-        If OK Then OK = sql_Select(Myconn.SqlConn, True, DtFlagi, "SELECT flg_id, flg_IdGrupy, flg_Numer, flg_Text FROM dbo.fl__Flagi WHERE flg_IdGrupy In (" & sqlIdGrupyFlag.ToString & ") ORDER BY flg_IdGrupy, flg_Text", "Błąd odczytu flag", Nothing, 1500, Nothing)
+        If OK Then OK = sql_Select(Myconn.SqlConn, True, DtFlagi, "SELECT flg_id, flg_IdGrupy, flg_Numer, flg_Text FROM dbo.fl__Flagi WHERE flg_IdGrupy In (" & sqlIdGrupyFlag & ") ORDER BY flg_IdGrupy, flg_Text", "Błąd odczytu flag", Nothing, 1500, Nothing)
 
         ' The group prefix is added only when several groups are loaded, so flags with the same
         ' text in different groups can be told apart.
@@ -52,7 +52,7 @@ Partial Public Class Form1
         If OK Then
             ' The default of -100 means no previous flag. When the previous flag is not found,
             ' "(dowolna)" is selected instead.
-            If PoprzedniaFlaga > -2 Then
+            If PoprzedniaFlaga > ComboMenuBox.IdBrakWyboru Then
                 OK = cmbM_Flaga.WybierzOpcjeID(PoprzedniaFlaga)
                 If Not OK Then OK = cmbM_Flaga.WybierzDowolny()
             Else

@@ -90,13 +90,13 @@ Partial Public Class Form1
     ''' </summary>
     Private Function Zapisz_TarkusXML(ByVal LDokId As List(Of PolaWlasne), ByVal PthDir As String) As List(Of PolaWlasne)
         Dim DTDok As New DataTable
-        Dim DTDokH As New DataTable
-        Dim DTPlatnik As New DataTable
+        Dim DTVat As New DataTable
+        Dim DTZrodlo As New DataTable
         Dim DTNabywca As New DataTable
         Dim DTOdbiorca As New DataTable
         Dim DTPoz As New DataTable
         Dim DokIdLoc As Integer
-        Dim CzyZalFaktura As Boolean
+        Dim CzyZaplacono As Boolean
 
         Dim LPlUtwo As New List(Of PolaWlasne)
         Dim FPathTxt As String, EmailKhLoc As String
@@ -121,7 +121,7 @@ Partial Public Class Form1
             ' Only document types 131072 to 131074 are exported to XML. Other types are reported
             ' and skipped.
             If plv.TypPola >= 131072 AndAlso plv.TypPola <= 131074 Then
-                CzyZalFaktura = False
+                CzyZaplacono = False
                 DokIdLoc = plv.IDPola
 
                 FPathTxt = IO.Path.Combine(PthDir, ReplaceCharFileName(plv.NazwaPola.Replace("\", "_").Replace(" ", "_").Replace("/", "_")))
@@ -140,8 +140,8 @@ Partial Public Class Form1
                 ' The data tables are reused for every document. The called functions clear them
                 ' first.
                 If DaneNabywcyOdbiorcy(DokIdLoc, DTNabywca, DTOdbiorca, "", "") Then
-                    If DaneDokumentu(DokIdLoc, DTDok, DTDokH, DTPoz, DTPlatnik, 2D, CzyZalFaktura, "", "", "") Then
-                        If fs_TarkusXML(DTDok, DTPoz, DTDokH, FPathTxt) Then
+                    If DaneDokumentu(DokIdLoc, DTDok, DTVat, DTPoz, DTZrodlo, 2D, CzyZaplacono, "", "", "") Then
+                        If fs_TarkusXML(DTDok, DTPoz, DTVat, FPathTxt) Then
 
 
                             ' The custom e-mail field takes priority over the contractor's own
@@ -168,7 +168,7 @@ Partial Public Class Form1
                      "Dokument " & plv.NazwaPola & " nie jest obsługiwany w zakresie eksportu i zostanie pominięty", Nothing, Nothing, Nothing)
             End If
             ' Percent done, capped at 100. For example, item 3 of 8 gives Int(37.5) = 37.
-            pg1.Value = If(Int(CDbl(LicznikLoc) / CDbl(MaxLicznikLoc) * 100.0R) > 100, 100, Int(CDbl(LicznikLoc) / CDbl(MaxLicznikLoc) * 100.0R))
+            pg1.Value = If(Int(LicznikLoc / MaxLicznikLoc * 100.0R) > 100, 100, Int(LicznikLoc / MaxLicznikLoc * 100.0R))
             LicznikLoc += 1
         Next
 
@@ -181,11 +181,11 @@ Partial Public Class Form1
     ''' </summary>
     Private Function Zapisz_INGFaktoring(ByVal LDokId As List(Of PolaWlasne), ByVal PthDir As String) As List(Of PolaWlasne)
         Dim CzystyStatus As Boolean = True
-        Dim DTAkwHLoc As New DataTable
+        Dim DTDokHLoc As New DataTable
         Dim LPlUtwo As New List(Of PolaWlasne)
-        Dim LQueryLoc As New List(Of Integer)
+        Dim LIdDoLoguLoc As New List(Of Integer)
 
-        Dim NoweemailLoc As String, SqlSelLoc As String, PathTxtLoc As String
+        Dim NazwyDokumentowLoc As String, SqlSelLoc As String, PathTxtLoc As String
         Dim NabywcaLoc As String, KwNumerLoc As String
         Dim KwDataWystLoc As Date, KwDoDataZapLoc As Date
         Dim KwWartoscLoc As Decimal, KwWartoscWWalucieLoc As Decimal, KwWartoscWVATLoc As Decimal, KwKursLoc As Decimal
@@ -196,9 +196,9 @@ Partial Public Class Form1
         Dim LicznikLoc As Integer, MaxLicznikLoc As Integer
 
         Dim pw1 As PolaWlasne
-        Dim StrLog As StreamWriter = Nothing
+        Dim PlikCsv As StreamWriter = Nothing
         LicznikLoc = 1
-        NoweemailLoc = ""
+        NazwyDokumentowLoc = ""
         MaxLicznikLoc = LDokId.Count
 
         ' When VMoney2 is not positive or no documents are selected, no file is created and an
@@ -224,7 +224,7 @@ Partial Public Class Form1
             PathTxtLoc &= ".csv"
 
             Try
-                StrLog = New StreamWriter(PathTxtLoc, False, System.Text.Encoding.UTF8)
+                PlikCsv = New StreamWriter(PathTxtLoc, False, System.Text.Encoding.UTF8)
 
                 ' The amount in currency is the sum of all the payment amount columns, with each
                 ' NULL counted as 0.
@@ -242,8 +242,8 @@ Partial Public Class Form1
                         lb_status.Text = "Eksport " & plv.NazwaPola
                         ' A failed read or a missing row skips the document without the
                         ' incomplete-data message.
-                        If sql_Select(Myconn.SqlConn, True, DTAkwHLoc, SqlSelLoc & plv.IDPola.ToString, "Błąd odczytu danych dokumentu: " & plv.NazwaPola, Nothing, 1500, Nothing) AndAlso DTAkwHLoc.Rows.Count > 0 Then
-                            With DTAkwHLoc.Rows(0)
+                        If sql_Select(Myconn.SqlConn, True, DTDokHLoc, SqlSelLoc & plv.IDPola.ToString, "Błąd odczytu danych dokumentu: " & plv.NazwaPola, Nothing, 1500, Nothing) AndAlso DTDokHLoc.Rows.Count > 0 Then
+                            With DTDokHLoc.Rows(0)
                                 Dim ZapisanoLoc As Boolean = False
 
                                 ' Text columns are cut to 20 characters; the currency is cut to 3.
@@ -289,13 +289,13 @@ Partial Public Class Form1
                                         ' issue date; due date; gross; VAT; currency; corrected
                                         ' number. Amounts use the current culture's decimal
                                         ' separator.
-                                        StrLog.WriteLine(NabywcaLoc & ";" & KwNumerLoc & ";" & KwDataWystLoc.ToString("dd.MM.yyyy") & ";" & KwDoDataZapLoc.ToString("dd.MM.yyyy") & ";" & KwWartoscLoc.ToString("0.00") & ";" & KwWartoscWVATLoc.ToString("0.00") & ";" & KwWalutaLoc & ";" & KwDoNrPelnyLoc)
+                                        PlikCsv.WriteLine(NabywcaLoc & ";" & KwNumerLoc & ";" & KwDataWystLoc.ToString("dd.MM.yyyy") & ";" & KwDoDataZapLoc.ToString("dd.MM.yyyy") & ";" & KwWartoscLoc.ToString("0.00") & ";" & KwWartoscWVATLoc.ToString("0.00") & ";" & KwWalutaLoc & ";" & KwDoNrPelnyLoc)
                                         ' These IDs are logged only after the whole file has been
                                         ' written without an exception.
-                                        LQueryLoc.Add(plv.IDPola)
+                                        LIdDoLoguLoc.Add(plv.IDPola)
                                         ' This builds a comma-separated list of the exported
                                         ' document names for the result entry.
-                                        NoweemailLoc &= If(Len(NoweemailLoc) = 0, "", ", ") & plv.NazwaPola
+                                        NazwyDokumentowLoc &= If(Len(NazwyDokumentowLoc) = 0, "", ", ") & plv.NazwaPola
 
                                         ZapisanoLoc = True
                                     End If
@@ -312,7 +312,7 @@ Partial Public Class Form1
                              "Dokument " & plv.NazwaPola & " nie jest obsługiwany w zakresie eksportu i zostanie pominięty", Nothing, Nothing, Nothing)
                     End If
                     ' Percent done, capped at 100. For example, item 3 of 8 gives Int(37.5) = 37.
-                    pg1.Value = If(Int(CDbl(LicznikLoc) / CDbl(MaxLicznikLoc) * 100.0R) > 100, 100, Int(CDbl(LicznikLoc) / CDbl(MaxLicznikLoc) * 100.0R))
+                    pg1.Value = If(Int(LicznikLoc / MaxLicznikLoc * 100.0R) > 100, 100, Int(LicznikLoc / MaxLicznikLoc * 100.0R))
                     LicznikLoc += 1
                 Next
 
@@ -324,9 +324,9 @@ Partial Public Class Form1
             ' The writer is closed before the file may be deleted below, so its handle is
             ' released.
             Try
-                If StrLog IsNot Nothing Then
-                    StrLog.Close()
-                    StrLog.Dispose()
+                If PlikCsv IsNot Nothing Then
+                    PlikCsv.Close()
+                    PlikCsv.Dispose()
                 End If
             Catch
             End Try
@@ -335,8 +335,8 @@ Partial Public Class Form1
             ' stays empty.
             If CzystyStatus Then
                 ' A single entry carries the CSV path, konf.VStr5 and the joined document names.
-                LPlUtwo.Add(New PolaWlasne(16, PathTxtLoc, konf.VStr5, 0, NoweemailLoc, True))
-                For Each x As Integer In LQueryLoc
+                LPlUtwo.Add(New PolaWlasne(16, PathTxtLoc, konf.VStr5, 0, NazwyDokumentowLoc, True))
+                For Each x As Integer In LIdDoLoguLoc
                     InsertLogWysylka(Myconn.SqlConn, x, 16, 1, Date.Now, Nothing)
                 Next
             Else

@@ -23,22 +23,22 @@ Partial Public Class Form1
         Dim DtKH As New DataTable 'dane slownika 
         Dim DtKHAdr As New DataTable 'dane kontrahenta/odbiorcy
         Dim DtZrodl As New DataTable 'dane zrodłowego magazynu
-        Dim DtPlat As New DataTable
+        Dim DtVat As New DataTable
         Dim DtSpr As New DataTable
 
         Dim IdDok As Integer
         Dim czyZaplacono As Boolean
-        Dim LSPlikiBLOZ As New List(Of PolaWlasne)
+        Dim LSPlikiUtworzone As New List(Of PolaWlasne)
         Dim FilePath As String
 
         Dim i As Integer
         Dim ile As Integer
         ' The default is a SQL empty-string literal, so the ISNULL expression passed to
         ' DaneNabywcyOdbiorcy stays valid when no symbol field is configured.
-        Dim FPthB As String = "''"
+        Dim PoleSymbolKamsoft As String = "''"
         Dim jmPlyB As String = ""
         Dim jmPlyS As String = ""
-        Dim PlyB As String = ""
+        Dim PolaPozycjiDodatkowe As String = ""
 
         Dim czyBrakPliku As Boolean = False
 
@@ -54,16 +54,16 @@ Partial Public Class Form1
                 FilePath = pok.PoleSQL
             Else
                 blad("Brak pola własnego zapisanego w konfiguracji eksportu Email kontrahenta do wysyłki", Nothing, Nothing, Nothing)
-                Return LSPlikiBLOZ
+                Return LSPlikiUtworzone
             End If
         End If
         If konf.VInt6 <> 0 AndAlso konf.VInt6 > -1000 Then
             pok = LSPolaKhKamsoft.Find(Function(p) p.IDPola = konf.VInt6)
             If pok IsNot Nothing Then
-                FPthB = pok.PoleSQL
+                PoleSymbolKamsoft = pok.PoleSQL
             Else
                 blad("Brak pola własnego zapisanego w konfiguracji eksportu Symbol Kamsoft Kontrahenta", Nothing, Nothing, Nothing)
-                Return LSPlikiBLOZ
+                Return LSPlikiUtworzone
             End If
         End If
         If konf.VInt10 <> 0 AndAlso konf.VInt10 > -1000 Then
@@ -72,7 +72,7 @@ Partial Public Class Form1
                 jmPlyS = pok.PoleSQL
             Else
                 blad("Brak pola własnego zapisanego w konfiguracji eksportu Symbol Towaru w.g. KS-ZSA", Nothing, Nothing, Nothing)
-                Return LSPlikiBLOZ
+                Return LSPlikiUtworzone
             End If
         End If
         If konf.VInt3 <> 0 AndAlso konf.VInt3 > -1000 Then
@@ -82,13 +82,13 @@ Partial Public Class Form1
                 jmPlyB = pok.PoleSQL
             Else
                 blad("Brak pola własnego towarów zapisanego w konfiguracji eksportu kod BLOZ-7", Nothing, Nothing, Nothing)
-                Return LSPlikiBLOZ
+                Return LSPlikiUtworzone
             End If
         End If
         If konf.VBool7 Then 'sprawdzanie czy mozna dolaczyc transformatę
             Try
-                If File.Exists(Path.Combine(StartowyDir, XMLSKamsoftFile)) Then
-                    Dim TTemp As String = File.ReadAllText(Path.Combine(StartowyDir, XMLSKamsoftFile))
+                If File.Exists(Path.Combine(StartowyDir, XSLKamsoftFile)) Then
+                    File.ReadAllText(Path.Combine(StartowyDir, XSLKamsoftFile))
 
                 Else
                     czyBrakPliku = True
@@ -99,7 +99,7 @@ Partial Public Class Form1
             If czyBrakPliku Then
                 blad("Włączono generowanie XMLa z dołączoną transformatą." & NewLine(1) &
                      "Brak pliku z transformatą w katalogu z programem: " & NewLine(1) &
-                     Path.Combine(StartowyDir, XMLSKamsoftFile) & NewLine(1) & NewLine(1) &
+                     Path.Combine(StartowyDir, XSLKamsoftFile) & NewLine(1) & NewLine(1) &
                      "Wyłączono opcję dołączania transformaty", Nothing, Nothing, Nothing)
                 ' konf is Shared, so switching the option off here also holds for later exports in
                 ' this session.
@@ -113,8 +113,8 @@ Partial Public Class Form1
         ' Builds the extra item column list for DaneDokumentu. Both names are joined with ", ",
         ' one name stands alone, or the list is empty. For example, "a" and "b" give "a, b", and
         ' only "b" gives "b".
-        PlyB = IIf(String.IsNullOrEmpty(jmPlyB), "", jmPlyB)
-        PlyB += If(String.IsNullOrEmpty(PlyB) OrElse String.IsNullOrEmpty(jmPlyS), "", ", ") & IIf(String.IsNullOrEmpty(jmPlyS), "", jmPlyS)
+        PolaPozycjiDodatkowe = IIf(String.IsNullOrEmpty(jmPlyB), "", jmPlyB)
+        PolaPozycjiDodatkowe += If(String.IsNullOrEmpty(PolaPozycjiDodatkowe) OrElse String.IsNullOrEmpty(jmPlyS), "", ", ") & IIf(String.IsNullOrEmpty(jmPlyS), "", jmPlyS)
 
         ' With no documents the seller check is skipped.
         If (ile > 0) Then
@@ -162,8 +162,8 @@ Partial Public Class Form1
                         Application.DoEvents()
                         ' The column is aliased kh_SymbolKamsoft because fs_KamsoftXMLKh reads it
                         ' under that name.
-                        If DaneNabywcyOdbiorcy(IdDok, DtKH, DtKHAdr, "ISNULL (" & FPthB & ",'') as kh_SymbolKamsoft", "") Then
-                            If DaneDokumentu(IdDok, DtDoc, DtPlat, DtPoz, DtZrodl, konf.VMoney1, czyZaplacono, "", "", PlyB) Then
+                        If DaneNabywcyOdbiorcy(IdDok, DtKH, DtKHAdr, "ISNULL (" & PoleSymbolKamsoft & ",'') as kh_SymbolKamsoft", "") Then
+                            If DaneDokumentu(IdDok, DtDoc, DtVat, DtPoz, DtZrodl, konf.VMoney1, czyZaplacono, "", "", PolaPozycjiDodatkowe) Then
                                 If DtDoc.Rows.Count > 0 Then
                                     ' A correction whose corrected document has parameter 131074
                                     ' is reported and skipped. No file, log entry or e-mail
@@ -175,7 +175,7 @@ Partial Public Class Form1
                                     Else
                                         ' This flag tells fs_KamsoftXML the document is a
                                         ' correction (type 393216).
-                                        If fs_KamsoftXML(DtDoc, DtPoz, DtPlat, DtKH, DtKHAdr, DtSpr,
+                                        If fs_KamsoftXML(DtDoc, DtPoz, DtVat, DtKH, DtKHAdr, DtSpr,
                                                          FilePath, jmPlyB, jmPlyS, pok.TypPola = 393216, konf.VMoney1) Then
                                             Dim Temail As String = ""
 
@@ -192,7 +192,7 @@ Partial Public Class Form1
                                             End If
                                             ' Only documents whose XML was written get into the
                                             ' returned list and the send log.
-                                            LSPlikiBLOZ.Add(New PolaWlasne(IdDok, FilePath, Temail, 0, pok.NazwaPola, True))
+                                            LSPlikiUtworzone.Add(New PolaWlasne(IdDok, FilePath, Temail, 0, pok.NazwaPola, True))
                                             InsertLogWysylka(Myconn.SqlConn, IdDok, 4, 1, Date.Now, Nothing)
                                         End If
                                     End If
@@ -210,7 +210,7 @@ Partial Public Class Form1
                 Next
             End If
         End If
-        Return LSPlikiBLOZ
+        Return LSPlikiUtworzone
 
     End Function
     Private Function Zapisz_EDIXML(ByVal LDokId As List(Of PolaWlasne), ByVal PthDir As String, ByVal Rodzaj As Integer) As List(Of PolaWlasne)
@@ -220,22 +220,22 @@ Partial Public Class Form1
         Dim DtKH As New DataTable 'dane slownika 
         Dim DtKHAdr As New DataTable 'dane kontrahenta/odbiorcy
         Dim DtZrodl As New DataTable 'dane zrodłowego magazynu
-        Dim DtPlat As New DataTable
+        Dim DtVat As New DataTable
 
         Dim IdDok As Integer
         Dim czyZaplacono As Boolean
-        Dim LSPlikiBLOZ As New List(Of PolaWlasne)
-        Dim PlyB As String = "''"
+        Dim LSPlikiUtworzone As New List(Of PolaWlasne)
+        Dim PoleKodOdbiorcy As String = "''"
         Dim pok As PolaWlasne
         Dim Plik As String = ""
 
         'pobieranie nazw pól własnych: InterMarche (1) pole kodu odbiorcy VInt1, EDI XML (2) pole GLN VInt2
         pok = If(Rodzaj = 1, LSPolaKInterMarche, LsPolaKEdiXML).Find(Function(p) p.IDPola = If(Rodzaj = 1, konf.VInt1, konf.VInt2))
         If pok IsNot Nothing Then
-            PlyB = pok.PoleSQL
+            PoleKodOdbiorcy = pok.PoleSQL
         Else
             blad("Brak pola własnego zapisanego w konfiguracji eksportu", Nothing, Nothing, Nothing)
-            Return LSPlikiBLOZ
+            Return LSPlikiUtworzone
         End If
         For Each pok In LDokId
             'pobieranie danych nagłówka dokumentu do kursora
@@ -244,18 +244,18 @@ Partial Public Class Form1
             IdDok = pok.IDPola
 
             ' Aliased GLN: fs_EDIxml reads the buyer code under this name.
-            If DaneNabywcyOdbiorcy(IdDok, DtKH, DtKHAdr, "ISNULL (" & PlyB & ",'') as GLN", "") Then
-                If DaneDokumentu(IdDok, DtDoc, DtPlat, DtPoz, DtZrodl, 0, czyZaplacono, "", "", "") Then
+            If DaneNabywcyOdbiorcy(IdDok, DtKH, DtKHAdr, "ISNULL (" & PoleKodOdbiorcy & ",'') as GLN", "") Then
+                If DaneDokumentu(IdDok, DtDoc, DtVat, DtPoz, DtZrodl, 0, czyZaplacono, "", "", "") Then
                     If fs_EDIxml(DtDoc, DtKH, DtPoz, Plik) Then
                         Dim Temail As String = ""
                         If DtKH.Rows.Count = 1 Then Temail = If(DtKH.Rows(0)("EmailEF").ToString.Contains("@"), DtKH.Rows(0)("EmailEF").ToString.Trim, If(DtKH.Rows(0)("kh_email").ToString.Contains("@"), DtKH.Rows(0)("kh_email").ToString.Trim, ""))
-                        LSPlikiBLOZ.Add(New PolaWlasne(IdDok, Plik, Temail, 0, pok.NazwaPola, True))
+                        LSPlikiUtworzone.Add(New PolaWlasne(IdDok, Plik, Temail, 0, pok.NazwaPola, True))
                         InsertLogWysylka(Myconn.SqlConn, IdDok, Rodzaj, 1, Date.Now, Nothing)
                     End If
                 End If
             End If
         Next
-        Return LSPlikiBLOZ
+        Return LSPlikiUtworzone
     End Function
 
     ''' <summary>
@@ -266,7 +266,7 @@ Partial Public Class Form1
     ''' </summary>
     Private Function fs_KamsoftXMLKh(ByVal DtKontrahent As DataTable, ByVal IVK As XmlElement, ByVal Xml As XmlDocument, ByVal CzyKontrahent As Boolean) As Boolean
         fs_KamsoftXMLKh = True
-        Dim DtKH As New DataTable
+        Dim DtKonta As New DataTable
         Dim XmlKontrahent As XmlElement
         Dim XmlKonta As XmlElement
         Dim xmlKonto As XmlElement
@@ -365,16 +365,16 @@ Partial Public Class Form1
                 End If
 
                 'odczyt kont/rachunkow bankowych
-                If sql_Select(Myconn.SqlConn, True, DtKH, "SELECT ISNULL (rb_numer,'') as numer, ISNULL (rb_bank,'') as bank FROM dbo.rb__RachBankowy WHERE rb_Status='N' AND rb_TypObiektu=" &
+                If sql_Select(Myconn.SqlConn, True, DtKonta, "SELECT ISNULL (rb_numer,'') as numer, ISNULL (rb_bank,'') as bank FROM dbo.rb__RachBankowy WHERE rb_Status='N' AND rb_TypObiektu=" &
                       If(CzyKontrahent, "1 AND rb_IdObiektu=" & DrKH("kh_id").ToString, "0") & If(CzyKontrahent, "", " AND rb_id IN (" & Wybor_Opcji.Str2IdSQL(konf.VStr4) & ")"),
-                      "Bład odczytu danych banków", Nothing, 1500, Nothing) AndAlso DtKH.Rows.Count > 0 Then
+                      "Bład odczytu danych banków", Nothing, 1500, Nothing) AndAlso DtKonta.Rows.Count > 0 Then
                     ' Reached only if the query succeeded and found rows, so konta is never empty.
                     ' Buyer accounts come from type 1 rows for its kh_id. Receiver accounts come
                     ' from type 0 rows limited to the ids listed in konf.VStr4. Both take only
                     ' rows with status 'N'.
                     XmlKonta = XmlKontrahent.AppendChild(Xml.CreateElement("konta"))
 
-                    For Each DKt As DataRow In DtKH.Rows
+                    For Each DKt As DataRow In DtKonta.Rows
                         xmlKonto = XmlKonta.AppendChild(Xml.CreateElement("konto"))
                         xmlKonto.AppendChild(Xml.CreateElement("bank-nazwa")).AppendChild(Xml.CreateTextNode(Strings.Left(DKt("bank").ToString, 100)))
                         xmlKonto.AppendChild(Xml.CreateElement("bank-nr-konta")).AppendChild(Xml.CreateTextNode(Strings.Left(DKt("numer").ToString, 50)))

@@ -11,16 +11,15 @@ Partial Public Class Form1
     Private Function fs_KamsoftXML(DtDoc As DataTable, DtPoz As DataTable, DtVat As DataTable _
                            , DtPlatnik As DataTable, DtOdbiorca As DataTable, DtSprzedawca As DataTable, PlikXML As String, twPoleBLOZ As String, twPoleKSZSA As String, Korekta As Boolean, RozbicieDostawy As Decimal) As Boolean
 
-        Dim XMLznaki() As String = New String() {" < ", " > ", ";", "&", "/", "%", "*"}
         'rozbicieDostawy 0 - nierozbijalna 1 - cała 2 - rozbita
         If DtDoc.Rows.Count < 1 Then
             Return False
         End If
-        Dim odf As String = ""
+        Dim transformataXsl As String = ""
         Try
             ' This clears the option on konf itself, not on a local copy, so the rest of this
             ' export builds the file without the stylesheet.
-            If konf.VBool7 Then odf = IO.File.ReadAllText(Path.Combine(StartowyDir, XMLSKamsoftFile))
+            If konf.VBool7 Then transformataXsl = IO.File.ReadAllText(Path.Combine(StartowyDir, XSLKamsoftFile))
         Catch ex As Exception
             blad("Błąd odczytu pliku z transformatą Kamsoft. Wyłączono opcję generowania transformaty", ex, Nothing, Nothing)
             konf.VBool7 = False
@@ -31,20 +30,20 @@ Partial Public Class Form1
         Dim Brutto As Boolean = IIf(drD("dok_CenyTyp") = 0, False, True)
         Dim platnikId As Integer = drD("dok_PlatnikId")
         Dim odbiorcaId As Integer = drD("dok_OdbiorcaId")
-        Dim dVal As String = "PLN"
+        Dim waluta As String = "PLN"
         ' The currency defaults to PLN and is cut to its first three characters in upper case,
         ' e.g. " eur " gives "EUR".
         If Not IsDBNull(drD("dok_Waluta")) AndAlso Not String.IsNullOrEmpty(drD("dok_Waluta").ToString) Then
-            dVal = Microsoft.VisualBasic.Left(drD("dok_Waluta").ToString.Trim.ToUpper, 3)
+            waluta = Microsoft.VisualBasic.Left(drD("dok_Waluta").ToString.Trim.ToUpper, 3)
         End If
         Dim doc_Id As Integer = drD("dok_id")
         ' The correction reason is the first non-blank pkr_Nazwa among the positions. Without one,
         ' the fixed text is kept.
-        Dim kwKorekty As String = "Nie podano przyczyny"
+        Dim przyczynaKorekty As String = "Nie podano przyczyny"
         If Korekta Then
             For Each dr As DataRow In DtPoz.Rows
                 If Not IsDBNull(dr("pkr_Nazwa")) AndAlso Not String.IsNullOrEmpty(dr("pkr_Nazwa").ToString.Trim) Then
-                    kwKorekty = dr("pkr_Nazwa").ToString.Trim
+                    przyczynaKorekty = dr("pkr_Nazwa").ToString.Trim
                     Exit For
                 End If
             Next
@@ -195,12 +194,12 @@ Partial Public Class Form1
             fakturyXML = ksxXML.AppendChild(xmlDoc.CreateElement("faktury"))
             fakturaXML = fakturyXML.AppendChild(xmlDoc.CreateElement("faktura"))
             naglowekXML = fakturaXML.AppendChild(xmlDoc.CreateElement("naglowek"))
-            Dim dVal1 As Date = drD("dok_DataWyst")
+            Dim dataVal As Date = drD("dok_DataWyst")
             ' The issue date always carries midnight as its time.
-            naglowekXML.AppendChild(xmlDoc.CreateElement("data-wystawienia")).AppendChild(xmlDoc.CreateTextNode(dVal1.ToString("yyyy-MM-ddT00:00:00")))
+            naglowekXML.AppendChild(xmlDoc.CreateElement("data-wystawienia")).AppendChild(xmlDoc.CreateTextNode(dataVal.ToString("yyyy-MM-ddT00:00:00")))
             If Not IsDBNull(drD("dok_DataZakonczenia")) Then
-                dVal1 = drD("dok_DataZakonczenia")
-                naglowekXML.AppendChild(xmlDoc.CreateElement("data-sprzedazy")).AppendChild(xmlDoc.CreateTextNode(dVal1.ToString("yyyy-MM-dd")))
+                dataVal = drD("dok_DataZakonczenia")
+                naglowekXML.AppendChild(xmlDoc.CreateElement("data-sprzedazy")).AppendChild(xmlDoc.CreateTextNode(dataVal.ToString("yyyy-MM-dd")))
             End If
             ' The seller id is always this constant and is not read from DtSprzedawca.
             naglowekXML.AppendChild(xmlDoc.CreateElement("id-knt-sprzedawcy")).AppendChild(xmlDoc.CreateTextNode("999999999"))
@@ -210,8 +209,8 @@ Partial Public Class Form1
             naglowekXML.AppendChild(xmlDoc.CreateElement("id-knt-platnika")).AppendChild(xmlDoc.CreateTextNode(platnikId.ToString))
             ' Dates on or before 2000-01-01 count as unset and the element is left out.
             If Not IsDBNull(drD("dok_PlatTermin")) AndAlso drD("dok_PlatTermin") > #1/1/2000# Then
-                dVal1 = drD("dok_PlatTermin")
-                naglowekXML.AppendChild(xmlDoc.CreateElement("termin-platnosci")).AppendChild(xmlDoc.CreateTextNode(dVal1.ToString("yyyy-MM-dd")))
+                dataVal = drD("dok_PlatTermin")
+                naglowekXML.AppendChild(xmlDoc.CreateElement("termin-platnosci")).AppendChild(xmlDoc.CreateTextNode(dataVal.ToString("yyyy-MM-dd")))
             End If
             If Not IsDBNull(drD("dok_NrPelny")) AndAlso Not String.IsNullOrEmpty(CStr(drD("dok_NrPelny"))) Then
                 naglowekXML.AppendChild(xmlDoc.CreateElement("nr-faktury")).AppendChild(xmlDoc.CreateTextNode(Microsoft.VisualBasic.Left(drD("dok_NrPelny").ToString.Trim, 50)))
@@ -239,26 +238,26 @@ Partial Public Class Form1
                 If Not IsDBNull(drD("dok_DoDokId")) AndAlso drD("dok_DoDokId") > 0 Then
                     naglowekXML.AppendChild(xmlDoc.CreateElement("id-faktury-oryginalu")).AppendChild(xmlDoc.CreateTextNode(Microsoft.VisualBasic.Left(drD("dok_DoDokId").ToString, 18)))
                 End If
-                naglowekXML.AppendChild(xmlDoc.CreateElement("podstawa-korekty")).AppendChild(xmlDoc.CreateTextNode(Microsoft.VisualBasic.Left(kwKorekty, 60)))
+                naglowekXML.AppendChild(xmlDoc.CreateElement("podstawa-korekty")).AppendChild(xmlDoc.CreateTextNode(Microsoft.VisualBasic.Left(przyczynaKorekty, 60)))
             End If
-            Dim dwaVal As Decimal
+            Dim kursWaluty As Decimal
             ' A missing rate counts as 1, so the amounts are taken as already in the invoice
             ' currency.
             If Not IsDBNull(drD("dok_WalutaKurs")) Then
-                dwaVal = CDec(drD("dok_WalutaKurs"))
+                kursWaluty = CDec(drD("dok_WalutaKurs"))
             Else
-                dwaVal = 1
+                kursWaluty = 1
             End If
             ' Header amounts are stored in PLN and divided by the rate to get the invoice
             ' currency. They are rounded to 2 places with Math.Round's default to-even rule. For
             ' example, 1230.00 / 4.1000 = 300.00, and a result of 0.125 becomes 0.12.
-            tVal = Math.Round(drD("dok_WartNetto") / dwaVal, 2)
+            tVal = Math.Round(drD("dok_WartNetto") / kursWaluty, 2)
             ' ToString follows the current culture, so a comma decimal separator is swapped for a
             ' dot. "0.00" adds no group separator, so 1234,5 becomes "1234.50".
             naglowekXML.AppendChild(xmlDoc.CreateElement("wartosc-netto")).AppendChild(xmlDoc.CreateTextNode(tVal.ToString("0.00").Replace(",", ".")))
-            tVal = Math.Round(drD("dok_WartBrutto") / dwaVal, 2)
+            tVal = Math.Round(drD("dok_WartBrutto") / kursWaluty, 2)
             naglowekXML.AppendChild(xmlDoc.CreateElement("wartosc-brutto")).AppendChild(xmlDoc.CreateTextNode(tVal.ToString("0.00").Replace(",", ".")))
-            tVal = Math.Round(drD("dok_WartVat") / dwaVal, 2)
+            tVal = Math.Round(drD("dok_WartVat") / kursWaluty, 2)
             naglowekXML.AppendChild(xmlDoc.CreateElement("wartosc-vat")).AppendChild(xmlDoc.CreateTextNode(tVal.ToString("0.00").Replace(",", ".")))
             ' The payment form follows whichever of the five amounts is largest and positive. Ties
             ' keep the earlier one because each test is strictly less-than, so cash 100 and card
@@ -319,15 +318,15 @@ Partial Public Class Form1
             naglowekXML.AppendChild(xmlDoc.CreateElement("forma-platnosci")).AppendChild(xmlDoc.CreateTextNode(Microsoft.VisualBasic.Left(FormaPlat, 40)))
             naglowekXML.AppendChild(xmlDoc.CreateElement("liczba-poz")).AppendChild(xmlDoc.CreateTextNode(DtPoz.Rows.Count.ToString))
             If Not IsDBNull(drD("dok_DataZakonczenia")) AndAlso drD("dok_DataZakonczenia") > #1/1/2000# Then
-                dVal1 = drD("dok_DataZakonczenia")
-                naglowekXML.AppendChild(xmlDoc.CreateElement("data-dostawy")).AppendChild(xmlDoc.CreateTextNode(dVal1.ToString("yyyy-MM-dd")))
+                dataVal = drD("dok_DataZakonczenia")
+                naglowekXML.AppendChild(xmlDoc.CreateElement("data-dostawy")).AppendChild(xmlDoc.CreateTextNode(dataVal.ToString("yyyy-MM-dd")))
             End If
-            naglowekXML.AppendChild(xmlDoc.CreateElement("waluta")).AppendChild(xmlDoc.CreateTextNode(dVal))
-            naglowekXML.AppendChild(xmlDoc.CreateElement("waluta-kurs")).AppendChild(xmlDoc.CreateTextNode(CDec(dwaVal).ToString("0.0000").Replace(",", ".")))
-            If dwaVal <> 1 OrElse String.Compare(dVal, "PLN") <> 0 Then
+            naglowekXML.AppendChild(xmlDoc.CreateElement("waluta")).AppendChild(xmlDoc.CreateTextNode(waluta))
+            naglowekXML.AppendChild(xmlDoc.CreateElement("waluta-kurs")).AppendChild(xmlDoc.CreateTextNode(kursWaluty.ToString("0.0000").Replace(",", ".")))
+            If kursWaluty <> 1 OrElse String.Compare(waluta, "PLN") <> 0 Then
                 If Not IsDBNull(drD("dok_WalutaDataKursu")) AndAlso drD("dok_WalutaDataKursu") > #1/1/2000# Then
-                    dVal1 = drD("dok_WalutaDataKursu")
-                    naglowekXML.AppendChild(xmlDoc.CreateElement("waluta-kurs-data")).AppendChild(xmlDoc.CreateTextNode(dVal1.ToString("yyyy-MM-dd")))
+                    dataVal = drD("dok_WalutaDataKursu")
+                    naglowekXML.AppendChild(xmlDoc.CreateElement("waluta-kurs-data")).AppendChild(xmlDoc.CreateTextNode(dataVal.ToString("yyyy-MM-dd")))
                 End If
             End If
             ' The -pln totals are the stored amounts as they are, without the rate division
@@ -355,32 +354,32 @@ Partial Public Class Form1
                 End If
                 pozycjaXML.AppendChild(xmlDoc.CreateElement("id-towaru")).AppendChild(xmlDoc.CreateTextNode(drP("tw_id").ToString))
                 If Korekta Then
-                    If dwaVal = 1 AndAlso String.Compare(dVal, "PLN") = 0 Then
+                    If kursWaluty = 1 AndAlso String.Compare(waluta, "PLN") = 0 Then
                         tVal = CDec(drP("CenaNettoPo"))
                     Else
                         tVal = CDec(drP("CenaWalNettoPo"))
                     End If
                     pozycjaXML.AppendChild(xmlDoc.CreateElement("cena-netto-bu")).AppendChild(xmlDoc.CreateTextNode(tVal.ToString("0.00").Replace(",", ".")))
-                    If dwaVal = 1 AndAlso String.Compare(dVal, "PLN") = 0 Then
+                    If kursWaluty = 1 AndAlso String.Compare(waluta, "PLN") = 0 Then
                         tVal = CDec(drP("CenaNettoPrzed"))
                     Else
                         tVal = CDec(drP("CenaWalNettoPrzed"))
                     End If
                     pozycjaXML.AppendChild(xmlDoc.CreateElement("cena-netto-bu-przed-kor")).AppendChild(xmlDoc.CreateTextNode(tVal.ToString("0.00").Replace(",", ".")))
-                    If dwaVal = 1 AndAlso String.Compare(dVal, "PLN") = 0 Then
+                    If kursWaluty = 1 AndAlso String.Compare(waluta, "PLN") = 0 Then
                         tVal = CDec(drP("CenaNettoPoRPo"))
                     Else
                         tVal = CDec(drP("CenaWalNettoPoRPo"))
                     End If
                     pozycjaXML.AppendChild(xmlDoc.CreateElement("cena-netto")).AppendChild(xmlDoc.CreateTextNode(tVal.ToString("0.00").Replace(",", ".")))
-                    If dwaVal = 1 AndAlso String.Compare(dVal, "PLN") = 0 Then
+                    If kursWaluty = 1 AndAlso String.Compare(waluta, "PLN") = 0 Then
                         tVal = CDec(drP("CenaNettoPoRPrzed"))
                     Else
                         tVal = CDec(drP("CenaWalNettoPoRPrzed"))
                     End If
                     pozycjaXML.AppendChild(xmlDoc.CreateElement("cena-netto-przed-kor")).AppendChild(xmlDoc.CreateTextNode(tVal.ToString("0.00").Replace(",", ".")))
                     'wartosc jest obliczana w raporcie stad rozbieznosci
-                    If dwaVal = 1 Then
+                    If kursWaluty = 1 Then
                         fWartNettoPo = CDec(drP("WartNettoPo"))
                         fWartBruttoPo = CDec(drP("WartBruttoPo"))
                         fWartVatPo = CDec(drP("WartVatPo"))
@@ -397,25 +396,25 @@ Partial Public Class Form1
                     End If
                     pozycjaXML.AppendChild(xmlDoc.CreateElement("wartosc-netto")).AppendChild(xmlDoc.CreateTextNode(fWartNettoPo.ToString("0.00").Replace(",", ".")))
                     pozycjaXML.AppendChild(xmlDoc.CreateElement("wartosc-netto-przed-kor")).AppendChild(xmlDoc.CreateTextNode(fWartNettoPrz.ToString("0.00").Replace(",", ".")))
-                    If dwaVal = 1 AndAlso String.Compare(dVal, "PLN") = 0 Then
+                    If kursWaluty = 1 AndAlso String.Compare(waluta, "PLN") = 0 Then
                         tVal = CDec(drP("CenaBruttoPo"))
                     Else
                         tVal = CDec(drP("CenaWalBruttoPo"))
                     End If
                     pozycjaXML.AppendChild(xmlDoc.CreateElement("cena-brutto-bu")).AppendChild(xmlDoc.CreateTextNode(tVal.ToString("0.00").Replace(",", ".")))
-                    If dwaVal = 1 AndAlso String.Compare(dVal, "PLN") = 0 Then
+                    If kursWaluty = 1 AndAlso String.Compare(waluta, "PLN") = 0 Then
                         tVal = CDec(drP("CenaBruttoPrzed"))
                     Else
                         tVal = CDec(drP("CenaWalBruttoPrzed"))
                     End If
                     pozycjaXML.AppendChild(xmlDoc.CreateElement("cena-brutto-bu-przed-kor")).AppendChild(xmlDoc.CreateTextNode(tVal.ToString("0.00").Replace(",", ".")))
-                    If dwaVal = 1 AndAlso String.Compare(dVal, "PLN") = 0 Then
+                    If kursWaluty = 1 AndAlso String.Compare(waluta, "PLN") = 0 Then
                         tVal = CDec(drP("CenaBruttoPoRPo"))
                     Else
                         tVal = CDec(drP("CenaWalBruttoPoRPo"))
                     End If
                     pozycjaXML.AppendChild(xmlDoc.CreateElement("cena-brutto")).AppendChild(xmlDoc.CreateTextNode(tVal.ToString("0.00").Replace(",", ".")))
-                    If dwaVal = 1 AndAlso String.Compare(dVal, "PLN") = 0 Then
+                    If kursWaluty = 1 AndAlso String.Compare(waluta, "PLN") = 0 Then
                         tVal = CDec(drP("CenaBruttoPoRPrzed"))
                     Else
                         tVal = CDec(drP("CenaWalBruttoPoRPrzed"))
@@ -436,13 +435,13 @@ Partial Public Class Form1
                     pozycjaXML.AppendChild(xmlDoc.CreateElement("wartosc-vat-przed-kor")).AppendChild(xmlDoc.CreateTextNode(fWartVatPrz.ToString("0.00").Replace(",", ".")))
 
                 Else
-                    If dwaVal = 1 AndAlso String.Compare(dVal, "PLN") = 0 Then
+                    If kursWaluty = 1 AndAlso String.Compare(waluta, "PLN") = 0 Then
                         tVal = CDec(drP("ob_CenaNetto"))
                     Else
                         tVal = CDec(drP("ob_CenaWalNetto"))
                     End If
                     pozycjaXML.AppendChild(xmlDoc.CreateElement("cena-netto-bu")).AppendChild(xmlDoc.CreateTextNode(tVal.ToString("0.00").Replace(",", ".")))
-                    If dwaVal = 1 AndAlso String.Compare(dVal, "PLN") = 0 Then
+                    If kursWaluty = 1 AndAlso String.Compare(waluta, "PLN") = 0 Then
                         tVal = CDec(drP("ob_CenaNettoPoR"))
                     Else
                         tVal = CDec(drP("ob_CenaWalNettoPoR"))
@@ -456,7 +455,7 @@ Partial Public Class Form1
                         fIloscVal = CDec(drP("IloscJMPozycji"))
                     End If
                     If RozbicieDostawy = 3 Then
-                        If dwaVal = 1 Then
+                        If kursWaluty = 1 Then
                             fWartNettoPo = CDec(drP("ob_WartNettoPoR"))
                             fWartBruttoPo = CDec(drP("ob_WartBruttoPoR"))
                             fWartVatPo = fWartBruttoPo - fWartNettoPo
@@ -468,7 +467,7 @@ Partial Public Class Form1
                     Else
                         ' Outside mode 3, a rate of 1 takes VAT from WartVatFSPozycji, while any
                         ' other rate derives it as brutto minus netto.
-                        If dwaVal = 1 Then
+                        If kursWaluty = 1 Then
                             fWartNettoPo = CDec(drP("ob_WartNettoPoR"))
                             fWartBruttoPo = CDec(drP("ob_WartBruttoPoR"))
                             fWartVatPo = CDec(drP("WartVatFSPozycji"))
@@ -479,13 +478,13 @@ Partial Public Class Form1
                         End If
                     End If
                     pozycjaXML.AppendChild(xmlDoc.CreateElement("wartosc-netto")).AppendChild(xmlDoc.CreateTextNode(fWartNettoPo.ToString("0.00").Replace(",", ".")))
-                    If dwaVal = 1 AndAlso String.Compare(dVal, "PLN") = 0 Then
+                    If kursWaluty = 1 AndAlso String.Compare(waluta, "PLN") = 0 Then
                         tVal = CDec(drP("ob_CenaBrutto"))
                     Else
                         tVal = CDec(drP("ob_CenaWalBrutto"))
                     End If
                     pozycjaXML.AppendChild(xmlDoc.CreateElement("cena-brutto-bu")).AppendChild(xmlDoc.CreateTextNode(tVal.ToString("0.00").Replace(",", ".")))
-                    If dwaVal = 1 AndAlso String.Compare(dVal, "PLN") = 0 Then
+                    If kursWaluty = 1 AndAlso String.Compare(waluta, "PLN") = 0 Then
                         tVal = CDec(drP("ob_CenaBruttoPoR"))
                     Else
                         tVal = CDec(drP("ob_CenaWalBruttoPoR"))
@@ -503,10 +502,10 @@ Partial Public Class Form1
                 ' one value.
                 If RozbicieDostawy = 1 Or RozbicieDostawy = 3 Then
                     If Not IsDBNull(drP("ob_Termin")) AndAlso drP("ob_Termin") > #1/1/2000# Then
-                        dVal1 = drP("ob_Termin")
-                        pozycjaXML.AppendChild(xmlDoc.CreateElement("data-waznosci")).AppendChild(xmlDoc.CreateTextNode(dVal1.ToString("yyyy-MM-dd")))
+                        dataVal = drP("ob_Termin")
+                        pozycjaXML.AppendChild(xmlDoc.CreateElement("data-waznosci")).AppendChild(xmlDoc.CreateTextNode(dataVal.ToString("yyyy-MM-dd")))
                         If Korekta Then
-                            pozycjaXML.AppendChild(xmlDoc.CreateElement("data-waznosci-przed-kor")).AppendChild(xmlDoc.CreateTextNode(dVal1.ToString("yyyy-MM-dd")))
+                            pozycjaXML.AppendChild(xmlDoc.CreateElement("data-waznosci-przed-kor")).AppendChild(xmlDoc.CreateTextNode(dataVal.ToString("yyyy-MM-dd")))
                         End If
                     End If
                     If Not IsDBNull(drP("ob_NumerSeryjny")) AndAlso Not String.IsNullOrEmpty(CStr(drP("ob_NumerSeryjny"))) Then
@@ -558,19 +557,19 @@ Partial Public Class Form1
                     fWartNettoPo = CDec(drP("vt_WartNetto"))
                     fWartBruttoPo = CDec(drP("vt_WartBrutto"))
                 End If
-                tVal = Math.Round(CDec(fWartVatPo / dwaVal), 2)
+                tVal = Math.Round(fWartVatPo / kursWaluty, 2)
                 stawkaXML.AppendChild(xmlDoc.CreateElement("wartosc-vat")).AppendChild(xmlDoc.CreateTextNode(tVal.ToString("0.00").Replace(",", ".")))
-                If dwaVal <> 1 OrElse String.Compare(dVal, "PLN") <> 0 Then
+                If kursWaluty <> 1 OrElse String.Compare(waluta, "PLN") <> 0 Then
                     stawkaXML.AppendChild(xmlDoc.CreateElement("wartosc-vat-pln")).AppendChild(xmlDoc.CreateTextNode(fWartVatPo.ToString("0.00").Replace(",", ".")))
                 End If
-                tVal = Math.Round(CDec(fWartNettoPo / dwaVal), 2)
+                tVal = Math.Round(fWartNettoPo / kursWaluty, 2)
                 stawkaXML.AppendChild(xmlDoc.CreateElement("wartosc-netto")).AppendChild(xmlDoc.CreateTextNode(tVal.ToString("0.00").Replace(",", ".")))
-                If dwaVal <> 1 OrElse String.Compare(dVal, "PLN") <> 0 Then
+                If kursWaluty <> 1 OrElse String.Compare(waluta, "PLN") <> 0 Then
                     stawkaXML.AppendChild(xmlDoc.CreateElement("wartosc-netto-pln")).AppendChild(xmlDoc.CreateTextNode(fWartNettoPo.ToString("0.00").Replace(",", ".")))
                 End If
-                tVal = Math.Round(CDec(fWartBruttoPo / dwaVal), 2)
+                tVal = Math.Round(fWartBruttoPo / kursWaluty, 2)
                 stawkaXML.AppendChild(xmlDoc.CreateElement("wartosc-brutto")).AppendChild(xmlDoc.CreateTextNode(tVal.ToString("0.00").Replace(",", ".")))
-                If dwaVal <> 1 OrElse String.Compare(dVal, "PLN") <> 0 Then
+                If kursWaluty <> 1 OrElse String.Compare(waluta, "PLN") <> 0 Then
                     stawkaXML.AppendChild(xmlDoc.CreateElement("wartosc-brutto-pln")).AppendChild(xmlDoc.CreateTextNode(fWartBruttoPo.ToString("0.00").Replace(",", ".")))
                 End If
             Next
@@ -591,13 +590,13 @@ Partial Public Class Form1
             ' Puts the xsi: prefix before schemaLocation in the serialized text. It matches only
             ' while the attribute value starts with http.
             swVal = swVal.Replace("schemaLocation=""http", "xsi:schemaLocation=""http")
-            If konf.VBool7 AndAlso Not String.IsNullOrEmpty(odf) Then
+            If konf.VBool7 AndAlso Not String.IsNullOrEmpty(transformataXsl) Then
                 ' Only the opening xsl:stylesheet tag and xsl:output are inserted here. The
-                ' closing tag has to come from odf, which is appended after the dokumenty element.
-                ' When odf is empty, the placeholder comment and the stylesheet instruction stay
+                ' closing tag has to come from transformataXsl, which is appended after the dokumenty element.
+                ' When transformataXsl is empty, the placeholder comment and the stylesheet instruction stay
                 ' in the file unchanged.
                 swVal = swVal.Replace("<!--RALSAZA Schema Insert-->", "<xsl:stylesheet version=""1.0"" xmlns:xsl=""http://www.w3.org/1999/XSL/Transform"" xmlns:ksx=""http://www.ks-ewd.pl/osoz-edi"" xmlns:ds=""http://www.w3.org/2000/09/xmldsig#"">" & Wspolne_RALSAZA.NewLine(1) & "<xsl:output encoding=""utf-8"" indent=""no"" method=""html""/>")
-                swVal &= Wspolne_RALSAZA.NewLine(1) & odf
+                swVal &= Wspolne_RALSAZA.NewLine(1) & transformataXsl
             End If
             System.Threading.Thread.Sleep(100)
 

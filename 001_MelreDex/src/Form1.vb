@@ -254,10 +254,10 @@ Partial Public Class Form1
 
     Friend LsDokTypWybr As New List(Of StrDokTyp)
     ''' <summary>
-    ''' Starts with one element, -1, not as an empty array, so Length is 1 before anything is
+    ''' Starts with one element, IdDowolny, not as an empty array, so Length is 1 before anything is
     ''' chosen.
     ''' </summary>
-    Friend DokTypZaznacz() As Integer = {-1}
+    Friend DokTypZaznacz() As Integer = {Wybor_Opcji.IdDowolny}
 
     ''' <summary>
     ''' 17 entries, indices 0 to 16. The position in the array is the index used to look up a
@@ -270,7 +270,7 @@ Partial Public Class Form1
 #End Region
 
 #Region "Słownik serializacja"
-    Friend XMLSKamsoftFile As String = "kamsoft_xsl.xsl"
+    Friend XSLKamsoftFile As String = "kamsoft_xsl.xsl"
 
 
 #Region "Dodatkowe opcje dla XML"

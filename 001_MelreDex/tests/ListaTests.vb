@@ -91,7 +91,7 @@ Public Class ListaTests
             F.CmbM_Okres.ZmienOkresWyswietlany(enumWyborDatyOkresy.Ostatnie7Dni, Date.MinValue, Date.MinValue, False)
             Assert.Equal("5,7", Lista())
             F.opc_TypDok.ZaznaczID(393216, True)
-            P.Wywolaj("fm_WyborPozycjiDodanie_KeyDown", F, New KeyEventArgs(Keys.F5))
+            P.Wywolaj("Form1_KeyDown", F, New KeyEventArgs(Keys.F5))
             Assert.Equal("7", Lista())
             ListaPelna()
             Assert.EndsWith(" 6", F.lb_IloscDok.Text)
@@ -102,7 +102,7 @@ Public Class ListaTests
                 Assert.Equal(o.Item3, Wiersz(o.Item1).Cells(o.Item2).ToolTipText)
             Next
             P.Siatka.CurrentCell = Wiersz(6).Cells("Data")
-            P.Wywolaj("fm_WyborPozycjiDodanie_KeyDown", F, New KeyEventArgs(Keys.F5))
+            P.Wywolaj("Form1_KeyDown", F, New KeyEventArgs(Keys.F5))
             Assert.Equal(6, CInt(P.Siatka.CurrentRow.Cells("dok_id").Value))
             Assert.True(P.Siatka.CurrentRow.Selected)
         Finally
@@ -127,17 +127,17 @@ Public Class ListaTests
     <Fact>
     Public Sub SzukanieF8ZawezaListeAZaznaczanieDotyczyWidocznych()
         ListaPelna()
-        P.Wywolaj("fm_WyborPozycjiDodanie_KeyDown", F, New KeyEventArgs(Keys.F8))
+        P.Wywolaj("Form1_KeyDown", F, New KeyEventArgs(Keys.F8))
         Assert.True(F.PanelF8.Visible)
         F.tx_F8.Text = "lipy"
-        P.Wywolaj("tx_F8_TextChanged", F.tx_F8, New KeyEventArgs(Keys.Enter))
+        P.Wywolaj("tx_F8_KeyDown", F.tx_F8, New KeyEventArgs(Keys.Enter))
         Assert.Equal("2,5,7", Lista())
         F.ZaznaczWszystkieToolStripMenuItem.PerformClick()
         F.bt_F8_Czysc.PerformClick()
         Assert.Equal("", F.tx_F8.Text)
         Assert.Equal(Wszystkie, Lista())
         Assert.Equal("2,5,7", Zaznaczone())
-        P.Wywolaj("tx_F8_TextChanged", F.tx_F8, New KeyEventArgs(Keys.Escape))
+        P.Wywolaj("tx_F8_KeyDown", F.tx_F8, New KeyEventArgs(Keys.Escape))
         Assert.False(F.PanelF8.Visible)
         Assert.Same(F.bt_zamknij, F.CancelButton)
     End Sub
@@ -191,7 +191,7 @@ Public Class ListaTests
             Next
             F.OdznaczWszystkieToolStripMenuItem.PerformClick()
             Assert.Equal("Nie zaznaczono dokumentów do eksportu", Odmowa())
-            P.Wywolaj("fm_WyborPozycjiDodanie_KeyDown", F, New KeyEventArgs(Keys.F8))
+            P.Wywolaj("Form1_KeyDown", F, New KeyEventArgs(Keys.F8))
             F.tx_F8.Text = "nie ma takiego"
             F.bt_F8_OK.PerformClick()
             Assert.Equal("Brak danych", Odmowa())
@@ -215,7 +215,7 @@ Public Class ListaTests
         IO.Directory.CreateDirectory(katalog)
         Try
             F.CmbM_Okres.ZmienOkresWyswietlany(enumWyborDatyOkresy.Zakres, Date.Today.AddDays(-3), Date.Today, True)
-            P.Wywolaj("fm_WyborPozycjiDodanie_Close", F, EventArgs.Empty)
+            P.Wywolaj("Form1_Closed", F, EventArgs.Empty)
             Assert.Equal(CInt(enumWyborDatyOkresy.BiezacyMiesiac), Form1.GetRegDataI(Form1.LRegNameOkres))
             Form1.SetRegData(Form1.LRegNameDir, katalog)
             Form1.RodzajEksportow.Clear()
