@@ -146,7 +146,7 @@ Public Class fm_konfiguracja
 
 #End Region
 
-#Region "Wybór Cechy"
+#Region "Kamsoft - raportowanie dostaw"
 
     ''' <summary>
     ''' Runs after every change of the delivery-reporting option, but only once FormInited is set,
@@ -155,7 +155,7 @@ Public Class fm_konfiguracja
     ''' 61.61 twice, gives 123.22, which is 0.01 short of the line value. Answering Yes switches to
     ''' option 1.
     ''' </summary>
-    Private Sub cmbM_KamSoft_Rozbice_CheckedChanged()
+    Private Sub cmbM_KamsoftDostawy_ZmianaWyboru()
         If Not FormInited Then Exit Sub
 
         If cmbM_KamsoftDostawy.WybraneId = 3 Then
@@ -569,10 +569,10 @@ Public Class fm_konfiguracja
     End Sub
 
     ''' <summary>
-    ''' Handles Shown, not Load, so all cmbD_* objects are created only once the window is visible.
+    ''' All cmbD_* objects are created only once the window is visible.
     ''' The save handler depends on them.
     ''' </summary>
-    Private Sub fm_konfiguracja_Load(sender As Object, e As EventArgs) Handles Me.Shown
+    Private Sub fm_konfiguracja_Shown(sender As Object, e As EventArgs) Handles Me.Shown
 
         Dim katalog As String
 
@@ -617,7 +617,7 @@ Public Class fm_konfiguracja
             cmbM_KamsoftDostawy.Dodaj("Raportuj wszystkie kod serii/termin w rozbiciu na dostawy (NIE ZALECANE)", 3, False, Nothing, "")
             ' The callback is attached after the options are added, and it stays silent until
             ' FormInited is set.
-            cmbM_KamsoftDostawy.DodajUruchomienieProceduryPoZmianieWyboru(AddressOf cmbM_KamSoft_Rozbice_CheckedChanged)
+            cmbM_KamsoftDostawy.DodajUruchomienieProceduryPoZmianieWyboru(AddressOf cmbM_KamsoftDostawy_ZmianaWyboru)
         End If
 
         ' A stored value outside 1 to 3 leaves no option selected, which blocks saving while
