@@ -15,39 +15,39 @@ namespace MelreDex_COM
 		private readonly SqlConnection conn;
 		private readonly int stanowisko;
 		private readonly int program;
-		private readonly bool[] b = new bool[7];
-		private readonly string[] s = new string[] { "", "", "", "", "" };
-		private readonly int[] i = new int[10];
-		private readonly decimal[] m = new decimal[4];
+		private readonly bool[] vBool = new bool[7];
+		private readonly string[] vStr = new string[] { "", "", "", "", "" };
+		private readonly int[] vInt = new int[10];
+		private readonly decimal[] vMoney = new decimal[4];
 
 		public bool DefaultData = true;
 
-		public bool VBool1 { get => b[0]; set => b[0] = value; }
-		public bool VBool2 { get => b[1]; set => b[1] = value; }
-		public bool VBool3 { get => b[2]; set => b[2] = value; }
-		public bool VBool4 { get => b[3]; set => b[3] = value; }
-		public bool VBool5 { get => b[4]; set => b[4] = value; }
-		public bool VBool6 { get => b[5]; set => b[5] = value; }
-		public bool VBool7 { get => b[6]; set => b[6] = value; }
-		public string VStr1 { get => s[0]; set => s[0] = value; }
-		public string VStr2 { get => s[1]; set => s[1] = value; }
-		public string VStr3 { get => s[2]; set => s[2] = value; }
-		public string VStr4 { get => s[3]; set => s[3] = value; }
-		public string VStr5 { get => s[4]; set => s[4] = value; }
-		public int VInt1 { get => i[0]; set => i[0] = value; }
-		public int VInt2 { get => i[1]; set => i[1] = value; }
-		public int VInt3 { get => i[2]; set => i[2] = value; }
-		public int VInt4 { get => i[3]; set => i[3] = value; }
-		public int VInt5 { get => i[4]; set => i[4] = value; }
-		public int VInt6 { get => i[5]; set => i[5] = value; }
-		public int VInt7 { get => i[6]; set => i[6] = value; }
-		public int VInt8 { get => i[7]; set => i[7] = value; }
-		public int VInt9 { get => i[8]; set => i[8] = value; }
-		public int VInt10 { get => i[9]; set => i[9] = value; }
-		public decimal VMoney1 { get => m[0]; set => m[0] = value; }
-		public decimal VMoney2 { get => m[1]; set => m[1] = value; }
-		public decimal VMoney3 { get => m[2]; set => m[2] = value; }
-		public decimal VMoney4 { get => m[3]; set => m[3] = value; }
+		public bool VBool1 { get => vBool[0]; set => vBool[0] = value; }
+		public bool VBool2 { get => vBool[1]; set => vBool[1] = value; }
+		public bool VBool3 { get => vBool[2]; set => vBool[2] = value; }
+		public bool VBool4 { get => vBool[3]; set => vBool[3] = value; }
+		public bool VBool5 { get => vBool[4]; set => vBool[4] = value; }
+		public bool VBool6 { get => vBool[5]; set => vBool[5] = value; }
+		public bool VBool7 { get => vBool[6]; set => vBool[6] = value; }
+		public string VStr1 { get => vStr[0]; set => vStr[0] = value; }
+		public string VStr2 { get => vStr[1]; set => vStr[1] = value; }
+		public string VStr3 { get => vStr[2]; set => vStr[2] = value; }
+		public string VStr4 { get => vStr[3]; set => vStr[3] = value; }
+		public string VStr5 { get => vStr[4]; set => vStr[4] = value; }
+		public int VInt1 { get => vInt[0]; set => vInt[0] = value; }
+		public int VInt2 { get => vInt[1]; set => vInt[1] = value; }
+		public int VInt3 { get => vInt[2]; set => vInt[2] = value; }
+		public int VInt4 { get => vInt[3]; set => vInt[3] = value; }
+		public int VInt5 { get => vInt[4]; set => vInt[4] = value; }
+		public int VInt6 { get => vInt[5]; set => vInt[5] = value; }
+		public int VInt7 { get => vInt[6]; set => vInt[6] = value; }
+		public int VInt8 { get => vInt[7]; set => vInt[7] = value; }
+		public int VInt9 { get => vInt[8]; set => vInt[8] = value; }
+		public int VInt10 { get => vInt[9]; set => vInt[9] = value; }
+		public decimal VMoney1 { get => vMoney[0]; set => vMoney[0] = value; }
+		public decimal VMoney2 { get => vMoney[1]; set => vMoney[1] = value; }
+		public decimal VMoney3 { get => vMoney[2]; set => vMoney[2] = value; }
+		public decimal VMoney4 { get => vMoney[3]; set => vMoney[3] = value; }
 
 		public Konfiguracja_RALSAZA(SqlConnection conn, int stanowisko, int program, SqlTransaction trans)
 		{
@@ -63,10 +63,10 @@ namespace MelreDex_COM
 			if (dt.Rows.Count == 0)
 				return;
 			DataRow r = dt.Rows[0];
-			for (int k = 0; k < b.Length; k++) b[k] = Convert.ToInt32(r["kf_VBool" + (k + 1)]) != 0;
-			for (int k = 0; k < s.Length; k++) s[k] = r["kf_VStr" + (k + 1)].ToString();
-			for (int k = 0; k < i.Length; k++) i[k] = Convert.ToInt32(r["kf_VInt" + (k + 1)]);
-			for (int k = 0; k < m.Length; k++) m[k] = Convert.ToDecimal(r["kf_VMoney" + (k + 1)]);
+			for (int k = 0; k < vBool.Length; k++) vBool[k] = Convert.ToInt32(r["kf_VBool" + (k + 1)]) != 0;
+			for (int k = 0; k < vStr.Length; k++) vStr[k] = r["kf_VStr" + (k + 1)].ToString();
+			for (int k = 0; k < vInt.Length; k++) vInt[k] = Convert.ToInt32(r["kf_VInt" + (k + 1)]);
+			for (int k = 0; k < vMoney.Length; k++) vMoney[k] = Convert.ToDecimal(r["kf_VMoney" + (k + 1)]);
 			DefaultData = false;
 		}
 
@@ -96,10 +96,10 @@ namespace MelreDex_COM
 			SqlConnection c = polaczenie ?? conn;
 			List<string> kol = new List<string>();
 			List<SqlParameter> par = new List<SqlParameter>(Klucz());
-			for (int k = 0; k < b.Length; k++) Dodaj(kol, par, "kf_VBool" + (k + 1), b[k] ? 1 : 0);
-			for (int k = 0; k < s.Length; k++) Dodaj(kol, par, "kf_VStr" + (k + 1), s[k] ?? "");
-			for (int k = 0; k < i.Length; k++) Dodaj(kol, par, "kf_VInt" + (k + 1), i[k]);
-			for (int k = 0; k < m.Length; k++) Dodaj(kol, par, "kf_VMoney" + (k + 1), m[k]);
+			for (int k = 0; k < vBool.Length; k++) Dodaj(kol, par, "kf_VBool" + (k + 1), vBool[k] ? 1 : 0);
+			for (int k = 0; k < vStr.Length; k++) Dodaj(kol, par, "kf_VStr" + (k + 1), vStr[k] ?? "");
+			for (int k = 0; k < vInt.Length; k++) Dodaj(kol, par, "kf_VInt" + (k + 1), vInt[k]);
+			for (int k = 0; k < vMoney.Length; k++) Dodaj(kol, par, "kf_VMoney" + (k + 1), vMoney[k]);
 			try
 			{
 				using (SqlCommand cmd = new SqlCommand("UPDATE " + Tabela + " SET " + string.Join(", ", kol.ConvertAll(k => k + "=@" + k)) + " WHERE kf_PrgId=@prg AND kf_Stanowisko=@st", c, trans))

@@ -23,14 +23,12 @@ namespace MelreDex_COM
 
 		public static string NewLine()
 		{
-			string result = Environment.NewLine;
-			return result;
+			return Environment.NewLine;
 		}
 
 		public static string blad(string opis_par, Exception ex = null, SqlConnection mycon = null, string db = null)
 		{
-			string result;
-			string retval = "";
+			string komunikat = "";
 			bool powiadom_adm = true;
 			// With a null description no box is shown and an empty string is returned.
 			if (opis_par != null)
@@ -42,11 +40,10 @@ namespace MelreDex_COM
 					opis_par = opis_par.Substring(1);
 					powiadom_adm = false;
 				}
-				retval = Wspolne_RALSAZA.blad_opis(opis_par, ex, mycon, db, powiadom_adm);
-				Interaction.MsgBox(retval, MsgBoxStyle.Critical, "Eksport Dokumentów w formacie XML dla Evbefen".Replace("_", " ").Trim());
+				komunikat = Wspolne_RALSAZA.blad_opis(opis_par, ex, mycon, db, powiadom_adm);
+				Interaction.MsgBox(komunikat, MsgBoxStyle.Critical, "Eksport Dokumentów w formacie XML dla Evbefen".Replace("_", " ").Trim());
 			}
-			result = retval;
-			return result;
+			return komunikat;
 		}
 
 		public static void info(string opis_par)
