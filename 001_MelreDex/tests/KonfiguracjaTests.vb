@@ -18,13 +18,13 @@ Public Class KonfiguracjaTests
 
     ''' <summary>Wybiera pozycję menu; otwarte (gotowe) okno T obsługuje akcją i zamyka (jak Anuluj).</summary>
     Private Shared Sub Okno(Of T As Form)(menu As ToolStripItem, gotowe As Func(Of T, Boolean), akcja As Action(Of T))
-        Dim okno As T = Nothing, blad As Exception = Nothing
+        Dim obsluzone As T = Nothing, blad As Exception = Nothing
         Using tm As New Timer With {.Interval = 100}
             AddHandler tm.Tick,
                 Sub()
                     Dim f = Application.OpenForms.OfType(Of T)().FirstOrDefault(gotowe)
-                    If f Is Nothing OrElse okno IsNot Nothing Then Exit Sub
-                    okno = f
+                    If f Is Nothing OrElse obsluzone IsNot Nothing Then Exit Sub
+                    obsluzone = f
                     Try
                         akcja(f)
                     Catch ex As Exception

@@ -55,7 +55,7 @@ static class TSql
         return s.Length;
     }
 
-    // The rewrites of design.md: [names], IDENTITY (a, b), ON [PRIMARY], CONVERT(type, expr).
+    // The T-SQL rewrites: [names], IDENTITY (a, b), ON [PRIMARY], CONVERT(type, expr).
     public static string Rewrite(string sql)
     {
         sql = Brackets(sql);
