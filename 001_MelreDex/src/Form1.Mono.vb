@@ -40,10 +40,10 @@ Partial Public Class Form1
 
     ''' <summary>
     ''' Komórka obrazka z wartością DBNull (brak flagi, statusu) ma być pusta. CellFormatting z
-    ''' Form1.3 zostawia wtedy DBNull, a Mono próbuje zamienić DBNull na obrazek i zgłasza wyjątek
+    ''' Form1.Obrazki.vb zostawia wtedy DBNull, a Mono próbuje zamienić DBNull na obrazek i zgłasza wyjątek
     ''' przy rysowaniu (a dla Nothing rysuje znak braku obrazka); tu DBNull zamieniane jest na pusty
     ''' przezroczysty obrazek, a gotowy obrazek oznaczany jako sformatowany. Kolejność obu procedur
-    ''' CellFormatting nie ma znaczenia: Form1.3 wpisuje obrazek niezależnie od zastanej wartości.
+    ''' CellFormatting nie ma znaczenia: Form1.Obrazki.vb wpisuje obrazek niezależnie od zastanej wartości.
     ''' </summary>
     Private Sub dgv_dok_CellFormattingPusteObrazki(sender As Object, e As DataGridViewCellFormattingEventArgs) Handles dgv_dok.CellFormatting
         If e.ColumnIndex < 0 OrElse e.RowIndex < 0 Then Exit Sub
